@@ -1,10 +1,6 @@
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Dim Working_dir As String
-
-    Declare Function mciSendString Lib "winmm.dll" Alias "mciSendStringA" (ByVal lpstrCommand As String, ByVal lpstrReturnString As String, ByVal uReturnLength As UInteger, ByVal hwndCallback As Integer) As Integer
-
 
 
     Private Sub GenerateWaveFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GenerateWaveFile.Click
@@ -196,7 +192,7 @@ Partial Public Class Form1
 
             ' Negative values outside the 16-bit range end the program through the exit handler,
             ' so nothing below runs for them.
-            If a < 0 Then MsgBox("Negative long-tyte integer is not acceptable. a = " & a, Title:="Error at changebyte", Style:=vbCritical) : Call ExitToolStripMenuItem_Click(ExitToolStripMenuItem, New System.EventArgs())
+            If a < 0 Then MsgBox("Negative long-tyte integer is not acceptable. a = " & a, Title:="Error at changebyte", Buttons:=vbCritical) : Call ExitToolStripMenuItem_Click(ExitToolStripMenuItem, New System.EventArgs())
 
             ' Splits into four little-endian bytes, e.g. 44100 gives b1 = &H44, b2 = &HAC, b3 = 0,
             ' b4 = 0.
@@ -401,7 +397,7 @@ error_process:
         ElseIf analysis_sw = 3 Then
             Fileout_Transfer_Function_Data_Click(Fileout_Transfer_Function_Data, New System.EventArgs())
         Else
-            MsgBox("Unexpected analysis_sw, analysis_sw = " & analysis_sw, Title:="Error at Fileout_data_Click", Style:=vbCritical)
+            MsgBox("Unexpected analysis_sw, analysis_sw = " & analysis_sw, Title:="Error at Fileout_data_Click", Buttons:=vbCritical)
         End If
 
 

@@ -1,11 +1,6 @@
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    ''' <summary>
-    ''' Used as a tolerance when comparing doubles for equality.
-    ''' </summary>
-    Public Const zero = 0.00000000001
-
     '2015.11.4 A特性補正
 
     'Overall

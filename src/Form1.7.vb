@@ -17,7 +17,7 @@ Partial Public Class Form1
         s_rate_R = s_rate / CLng(Int(s_rate / Request_sumpling_ratio))
         s_dt_R = 1 / s_rate_R
 
-        ' Bin spacing. For example, 22050 Hz over 1024 points gives about 21.5 Hz per bin.
+        ' Bin spacing. For example, 22050 Hz over 2048 points gives about 10.8 Hz per bin.
         f0 = s_rate_R / FFTWaveSize
 
         ' Only the lower half of the spectrum, bins 1 to FFTWaveSize/2, gets a frequency and a
@@ -158,8 +158,8 @@ Partial Public Class Form1
         SamplingRateToolStripMenuItem.Text = "Sampling rate (8820 [Hz])"
         If trigger_switch = 1 Then
             ' The interval is the time one FFT frame takes at the decimated rate, times
-            ' measurement_period, in ms. With 1024 points at 8820 Hz and a period of 1, that is
-            ' about 116 ms, or 348 ms in trigger mode. The two highest rates use fixed intervals
+            ' measurement_period, in ms. With 2048 points at 8820 Hz and a period of 1, that is
+            ' about 232 ms, or 696 ms in trigger mode. The two highest rates use fixed intervals
             ' instead.
             Timer1.Interval = 3 * CInt(s_dt_R * FFTWaveSize * measurement_period * 1000)
         Else

@@ -3,12 +3,6 @@ Imports System.Media
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    ''' <summary>
-    ''' This threshold is applied to the product of the two channel magnitudes, not to each
-    ''' magnitude alone.
-    ''' </summary>
-    Public Const zero As Double = 0.00000000001
-
     Private Sub Test_Sound_Intensity_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Test_Sound_Intensity.Click
         '2013/4/23
         mono_ste = 2

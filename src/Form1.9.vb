@@ -4,11 +4,6 @@ Imports System.Math
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    ''' <summary>
-    ''' Threshold used as "zero" for sign tests and to guard the divisions in cal_Tranfer_function.
-    ''' </summary>
-    Public Const zero As Double = 0.00000000001
-
 
     '  averaging_status = 2   平均化開始ボタンを押して、タイマー１の次の実行を待っている。 averaging_status = 3　起動中だけど開始ボタンを押した後、シーケンス更新中
 

@@ -110,6 +110,8 @@ Partial Public Class Form1
     Dim it As Long
     Public Const pi As Double = 3.14159265358979
     Public Const zero As Double = 1.0E-11
+    Public Const FFTWaveSize As Integer = 2048
+    Public Const WaveSize As Integer = 1024
     Dim i_license, sw_alert_44100Hz, stop_request As Integer
 
 

@@ -614,6 +614,10 @@ Partial Public Class Form1
                 Ang_FFT_ave(i, 1) = 0.0#
                 Abs_FFT_ave(i, 2) = 0.0#
                 Ang_FFT_ave(i, 2) = 0.0#
+                Re_FFT_ave(i, 1) = 0.0#
+                Re_FFT_ave(i, 2) = 0.0#
+                Im_FFT_ave(i, 1) = 0.0#
+                Im_FFT_ave(i, 2) = 0.0#
                 Tra_Re_sum(i) = 0.0#
                 Tra_Im_sum(i) = 0.0#
                 SI_costh_ave(i) = 0.0#

@@ -114,6 +114,16 @@ Public Module Harness
         GetType(Timer).GetMethod("OnTick", Members).Invoke(Item(Of Timer)(form, "Timer1"), {EventArgs.Empty})
     End Sub
 
+    ''' <summary>Pumps messages, as the program's message loop does, until the condition holds.</summary>
+    Public Sub WaitFor(condition As Func(Of Boolean), Optional seconds As Double = 10)
+        Dim limit = DateTime.Now.AddSeconds(seconds)
+        Do Until condition()
+            If DateTime.Now > limit Then Throw New TimeoutException()
+            Application.DoEvents()
+            Threading.Thread.Sleep(5)
+        Loop
+    End Sub
+
     Public Function Array2(form As Form1, name As String) As Double(,)
         Return CType(GetField(form, name), Double(,))
     End Function

@@ -349,12 +349,10 @@ L1:
                     Im_FFT(j + 1, ich) = Im_wave(j)
                     A_weigh_wuck = Im_wave(j)
                 ElseIf A_weight_sw(ich) = 2 Then
-                    ' The weighting touches only Re_FFT and Im_FFT. Abs_FFT, Ang_FFT and the
-                    ' overall use the unweighted values held in A_weigh_wick and A_weigh_wuck.
-                    Re_FFT(j + 1, ich) = Re_wave(j) * A_weight(j)
-                    A_weigh_wick = Re_wave(j)
-                    Im_FFT(j + 1, ich) = Im_wave(j) * A_weight(j)
-                    A_weigh_wuck = Im_wave(j)
+                    Re_FFT(j + 1, ich) = Re_wave(j) * A_weight(j + 1)
+                    A_weigh_wick = Re_FFT(j + 1, ich)
+                    Im_FFT(j + 1, ich) = Im_wave(j) * A_weight(j + 1)
+                    A_weigh_wuck = Im_FFT(j + 1, ich)
                 Else
                     msg = "Unexpected A_weight_sw(ich)" + vbNewLine + vbNewLine
                     msg = msg + "ich = " + CStr(ich) + vbNewLine

@@ -10,8 +10,9 @@ Public Module Harness
 
     ''' <summary>Typed answers for the next InputBoxes; a dialog with no answer left is closed (Cancel).</summary>
     Public Answers As New Queue(Of String)
-    ''' <summary>Titles of the dialogs that came up.</summary>
+    ''' <summary>Titles of the dialogs that came up, and their messages.</summary>
     Public Seen As New List(Of String)
+    Public Said As New List(Of String)
     Public Folder As String
 
     ''' <summary>Runs a test body on an STA thread, as Windows Forms wants.</summary>
@@ -35,6 +36,7 @@ Public Module Harness
             End Sub)
         Answers.Clear()
         Seen.Clear()
+        Said.Clear()
         thread.SetApartmentState(Threading.ApartmentState.STA)
         thread.Start()
         thread.Join()
@@ -45,6 +47,8 @@ Public Module Harness
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If TypeOf f Is Form1 OrElse Not f.Visible Then Continue For
             Seen.Add(f.Text)
+            Dim text = f.GetType().GetField("msgbox_text", Members)
+            Said.Add(If(text Is Nothing, "", CStr(text.GetValue(f))))
             Dim box = f.Controls.OfType(Of TextBox).FirstOrDefault()
             If box IsNot Nothing AndAlso Answers.Count > 0 Then
                 box.Text = Answers.Dequeue()
@@ -123,6 +127,18 @@ Public Module Harness
             Threading.Thread.Sleep(5)
         Loop
     End Sub
+
+    ''' <summary>Presses Measure, lets Timer1 record and analyse one recording, and presses Measure again.</summary>
+    Public Sub MeasureOnce(form As Form1)
+        Click(form, "Measure")
+        WaitFor(Function() GetField(form, "measure_first") >= 2)
+        If Item(Of Button)(form, "Measure").Text = "Stop" Then Click(form, "Measure")
+    End Sub
+
+    ''' <summary>The rows of the message file, split at the tabs that pr() puts between the values.</summary>
+    Public Function MessageRows() As String()()
+        Return File.ReadAllLines(Path.Combine(Folder, "message_sound_intensity.txt")).Select(Function(l) l.Split(ControlChars.Tab)).ToArray()
+    End Function
 
     Public Function Array2(form As Form1, name As String) As Double(,)
         Return CType(GetField(form, name), Double(,))

@@ -1,16 +1,11 @@
 Public Class MeasureTests
-    ' Presses Measure and lets Timer1 tick until the cycle has analysed `cycles` recordings.
-    Private Shared Sub Measure(form As Form1, cycles As Integer)
-        Click(form, "Measure")
-        WaitFor(Function() GetField(form, "measure_first") > cycles OrElse Not Item(Of Timer)(form, "Timer1").Enabled AndAlso GetField(form, "measure_first") > 1)
-    End Sub
-
     <Fact>
     Public Sub Measure_records_reads_analyses_and_stops()
         Sta(Sub()
                 Dim form = StartLicensed()
                 RecorderInput(Tone(1000, 8000), Tone(1000, 4000), 88200)
-                Measure(form, 1)
+                Click(form, "Measure")
+                WaitFor(Function() GetField(form, "measure_first") = 2)
                 Dim n As Long = GetField(form, "n_of_data_R")
                 Assert.InRange(n, CLng(0.3 * 8820), CLng(0.6 * 8820))
                 Assert.Equal(Format(n / 8820, "0.000") & " [s]", Item(Of Label)(form, "Label13").Text)
@@ -37,8 +32,7 @@ Public Class MeasureTests
                 ' Channel 1 is silent, channel 2 carries the tone: channel 2 triggers.
                 RecorderInput(Function(i) 0, Tone(1000, 8000), 88200)
                 Item(Of RadioButton)(form, "RadioButton2").Checked = True
-                Measure(form, 1)
-                Click(form, "Measure")
+                MeasureOnce(form)
                 Dim wave = Array2(form, "wave_d_R")
                 Dim level = 1000.0
                 Dim crossing = Enumerable.Range(200, 5000).First(Function(i) Math.Abs(wave(i - 1, 2)) < level AndAlso Math.Abs(wave(i, 2)) >= level)
@@ -48,8 +42,7 @@ Public Class MeasureTests
                 ' On channel 1 nothing crosses: the FFT is skipped and the spectrum stays as it was.
                 Dim before = CType(Array2(form, "Re_FFT").Clone(), Double(,))
                 Item(Of RadioButton)(form, "RadioButton1").Checked = True
-                Measure(form, 1)
-                Click(form, "Measure")
+                MeasureOnce(form)
                 Assert.True(GetField(form, "trigger_point") > GetField(form, "n_of_data_R") - 2048)
                 Assert.Equal(before, Array2(form, "Re_FFT"))
 

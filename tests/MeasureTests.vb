@@ -6,8 +6,11 @@ Public Class MeasureTests
                 RecorderInput(Tone(1000, 8000), Tone(1000, 4000), 88200)
                 Click(form, "Measure")
                 WaitFor(Function() GetField(form, "measure_first") = 2)
+                ' The recorder saved the real time between the two ticks; every fifth sample is kept.
+                Dim frames = (New FileInfo(Path.Combine(Folder, "sound_intensity_temp.wav")).Length - 44) \ 4
+                Assert.True(frames >= 0.3 * 44100)
                 Dim n As Long = GetField(form, "n_of_data_R")
-                Assert.InRange(n, CLng(0.3 * 8820), CLng(0.6 * 8820))
+                Assert.Equal(frames \ 5, n)
                 Assert.Equal(Format(n / 8820, "0.000") & " [s]", Item(Of Label)(form, "Label13").Text)
                 Dim peak = CType(GetField(form, "max_FFT_freq"), Double())
                 Assert.InRange(peak(1), 1000 - 4.31, 1000 + 4.31)

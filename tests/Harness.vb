@@ -109,15 +109,6 @@ Public Module Harness
         Application.DoEvents()
     End Sub
 
-    Public Sub Invoke(form As Form1, name As String, ParamArray args() As Object)
-        GetType(Form1).GetMethod(name, Members).Invoke(form, args)
-    End Sub
-
-    ''' <summary>Timer1's tick as the timer raises it.</summary>
-    Public Sub Tick(form As Form1)
-        GetType(Timer).GetMethod("OnTick", Members).Invoke(Item(Of Timer)(form, "Timer1"), {EventArgs.Empty})
-    End Sub
-
     ''' <summary>Pumps messages, as the program's message loop does, until the condition holds.</summary>
     Public Sub WaitFor(condition As Func(Of Boolean), Optional seconds As Double = 10)
         Dim limit = DateTime.Now.AddSeconds(seconds)

@@ -24,11 +24,14 @@ Partial Public Class Form1
             Exit Sub
         Else
             Dim fileName As String = WaveFile
+            ' A missing or empty file is rejected, and the program goes on.
+            If Not File.Exists(fileName) Then
+                MsgBox("No such file: " + fileName, MsgBoxStyle.Critical, "Read wave file")
+                Exit Sub
+            End If
             Dim FileSize As Long = FileLen(fileName)
-            ' An empty file ends the whole application, not just this handler. FileLen raises an
-            ' exception if the file does not exist.
             If FileSize = 0 Then
-                End
+                Exit Sub
             End If
 
             fs = New FileStream(fileName, FileMode.Open, FileAccess.Read)
@@ -54,18 +57,18 @@ Partial Public Class Form1
             pr(0, bs(i), bs(i + 1), bs(i + 2), bs(i + 3), bs(i + 4), bs(i + 5), bs(i + 6), bs(i + 7), bs(i + 8), bs(i + 9), bs(i + 10), bs(i + 11))
             i = 36
             pr(0, bs(i), bs(i + 1), bs(i + 2), bs(i + 3), bs(i + 4), bs(i + 5), bs(i + 6), bs(i + 7))
-            ' Only bytes 24 and 25 form the sample rate, little-endian, so rates up to 65535 Hz
-            ' are read; for example bytes 68 and 172 give 172*256+68 = 44100.
-            s_rate = CDbl(CInt(bs(24 + 1) * 256 + bs(24)))
+            ' Bytes 24 to 27 form the sample rate, little-endian; for example bytes 68, 172, 0
+            ' and 0 give 172*256+68 = 44100.
+            s_rate = CDbl(BitConverter.ToUInt32(bs, 24))
             s_dt = 1 / s_rate
             ' WaveFile is reused here to hold the requested rate as text; the file name is no
             ' longer needed after this point.
             WaveFile = CStr(Request_sumpling_ratio)
             Dim k_Request_sumpling_ratio As Long
-            ' Request_sumpling_ratio must be positive and no larger than s_rate so the ratio is at
-            ' least 1. Int truncates it: 44100 / 4000 = 11.025 gives 11, and s_rate_R becomes
-            ' 44100 / 11 = 4009.09 Hz rather than exactly the requested rate.
-            k_Request_sumpling_ratio = CLng(Int(s_rate / CDbl(WaveFile))) ' resampling ratio
+            ' Int truncates the ratio: 44100 / 4000 = 11.025 gives 11, and s_rate_R becomes
+            ' 44100 / 11 = 4009.09 Hz rather than exactly the requested rate. A file slower than
+            ' the request keeps its own rate (ratio 1).
+            k_Request_sumpling_ratio = Math.Max(1, CLng(Int(s_rate / CDbl(WaveFile)))) ' resampling ratio
             Dim Fk_Request_sumpling_ratio As Double
             Fk_Request_sumpling_ratio = CDbl(k_Request_sumpling_ratio)
             s_rate_R = s_rate / Fk_Request_sumpling_ratio ' sampling rate of resampled
@@ -83,17 +86,24 @@ Partial Public Class Form1
                 MsgBox("Channel number = " + CStr(bs(22)), MsgBoxStyle.Critical, "Channel number error")
                 Exit Sub
             End If
+            ' Byte 34 is the bits per sample; only 16-bit samples are read.
+            If bs(34) <> 16 Then
+                MsgBox("Bits per sample = " + CStr(bs(34)), MsgBoxStyle.Critical, "Bits per sample error")
+                Exit Sub
+            End If
+            ' The samples are those of the data chunk, which ends at byte d_end.
+            Dim d_end As Long
             Dim m As Long
             m = 0
             Dim m1 As Long
             Dim m2 As Long
             If bs(22) = 1 Then ' mono
-                ' Starting at 42 and stepping by 2 before each read makes the first sample byte
-                ' 44, right after a 44-byte header. Each mono frame is 2 bytes.
-                i = 42
+                ' Starting 2 bytes before the data and stepping by 2 before each read makes the
+                ' first sample the data chunk's first byte. Each mono frame is 2 bytes.
+                i = Wave_data_chunk(bs, d_end) - 2
                 Do
                     i = i + 2
-                    If i <= FileSize - 1 Then
+                    If i + 1 <= d_end - 1 Then
                     Else
                         Exit Do
                     End If
@@ -121,19 +131,19 @@ Partial Public Class Form1
                             wave_d_min(1) = wave_d(m, 1)
                         End If
                     End If
-                    ' i is a byte offset, so this progress line appears every 10000 bytes. Both
-                    ' step sizes of 2 and 4 land on these multiples.
+                    ' i is a byte offset, so this progress line appears every 10000 bytes. With
+                    ' the data at byte 44, both step sizes of 2 and 4 land on these multiples.
                     If i Mod 10000 = 0 Then pr(1, "Data reading...", "i", i)
                 Loop
                 n_of_data = CLng(m)
             Else ' stereo
-                ' Starting at 40 and stepping by 4 makes the first frame begin at byte 44. Each
-                ' stereo frame is 4 bytes, with the first channel in bytes i and i+1 and the
-                ' second in i+2 and i+3.
-                i = 40
+                ' Starting 4 bytes before the data and stepping by 4 makes the first frame begin
+                ' at the data chunk's first byte. Each stereo frame is 4 bytes, with the first
+                ' channel in bytes i and i+1 and the second in i+2 and i+3.
+                i = Wave_data_chunk(bs, d_end) - 4
                 Do
                     i = i + 4
-                    If i <= FileSize - 1 Then
+                    If i + 3 <= d_end - 1 Then
                     Else
                         Exit Do
                     End If

@@ -12,7 +12,7 @@ Partial Public Class Form1
         Dim buf() As Byte
         Dim fs As System.IO.FileStream
 
-        Dim flen As Long, data As Long
+        Dim flen As Long, data As Long, d_end As Long
         Dim rn1 As Long, rn2 As Long, i_op As Long
         Dim read_Nf As Long
         Dim i_reduc_ratio As Long
@@ -51,14 +51,14 @@ Partial Public Class Form1
         'Read wav data and calculate sampling rate
         data = 0
         tt = -1 * s_dt
-        i_op = 40
+        i_op = Wave_data_chunk(buf, d_end) - 4
         averange(1) = 0
         averange(2) = 0
         Do
-            ' Samples start at byte 44 (40 plus the first step of 4). Each frame is left then
-            ' right, each a 16-bit little-endian value.
+            ' Samples start at the data chunk's first byte, and a frame cut short at its end is
+            ' dropped. Each frame is left then right, each a 16-bit little-endian value.
             i_op = i_op + 4
-            If i_op > flen - 1 Then Exit Do
+            If i_op + 3 > d_end - 1 Then Exit Do
             data = data + 1
             tt = tt + s_dt
             rn1 = buf(i_op + 1) * 256 + buf(i_op)
@@ -124,9 +124,9 @@ Partial Public Class Form1
             overrange_sw = 0
         End If
 
-        ' The rate is built from header bytes 24 and 25, little-endian, e.g. bytes 0x44 and 0xAC
-        ' give 172*256+68 = 44100 Hz.
-        s_rate = buf(25) * 256 + buf(24) 'Hz
+        ' The rate is built from header bytes 24 to 27, little-endian, e.g. bytes 0x44, 0xAC, 0
+        ' and 0 give 172*256+68 = 44100 Hz.
+        s_rate = BitConverter.ToUInt32(buf, 24) 'Hz
         s_dt = 1 / s_rate   'Hz
 
         '20150422
@@ -155,8 +155,9 @@ Partial Public Class Form1
             n_of_data_R = n_of_data
         Else
             ' The ratio is truncated to an integer, so the achieved rate can differ from the
-            ' request, e.g. 44100/8000 gives 5 and a rate of 8820 Hz.
-            i_reduc_ratio = Int(s_rate / Request_sumpling_ratio)
+            ' request, e.g. 44100/8000 gives 5 and a rate of 8820 Hz. A recording slower than the
+            ' request keeps its own rate (ratio 1).
+            i_reduc_ratio = Math.Max(1, Int(s_rate / Request_sumpling_ratio))
             s_rate_R_double = i_reduc_ratio
             s_rate_R = s_rate / s_rate_R_double 'Hz'
             s_dt_R = 1 / s_rate_R   'Hz'
@@ -225,6 +226,19 @@ L1:
         pr(1, "Error at Read_Wave_File_auto", Err.Description)
         ExitToolStripMenuItem_Click(ExitToolStripMenuItem, New System.EventArgs)
     End Sub
+
+    ' Byte offset of the first sample of a wave file; data_end gets the offset just past the last.
+    ' The chunks after the 12-byte RIFF header, each padded to an even size, are skipped up to the
+    ' data chunk.
+    Function Wave_data_chunk(ByVal buf() As Byte, ByRef data_end As Long) As Long
+        Dim pos As Long = 12
+        Do While pos + 8 <= buf.Length AndAlso System.Text.Encoding.ASCII.GetString(buf, pos, 4) <> "data"
+            pos = pos + 8 + ((BitConverter.ToUInt32(buf, pos + 4) + 1) And -2)
+        Loop
+        data_end = pos + 8
+        If data_end <= buf.Length Then data_end = Math.Min(buf.Length, data_end + BitConverter.ToUInt32(buf, pos + 4))
+        Return pos + 8
+    End Function
 
     '2015.11.2 FFT ver.1
     Sub FFT2048(ByVal st_point As Long, ByVal ich As Integer)

@@ -40,6 +40,44 @@ Public Class DebugMenuTests
     End Sub
 
     <Fact>
+    Public Sub Wave_files_are_read_from_their_data_chunk_at_their_own_rate()
+        Sta(Sub()
+                Dim form = StartForm()
+                Dim fast = Path.Combine(Folder, "fast.wav"), slow = Path.Combine(Folder, "slow.wav"), empty = Path.Combine(Folder, "empty.wav")
+                WriteWave(fast, 96000, Function(i) i, Function(i) -i, 9600, otherChunks:=True)
+                WriteWave(slow, 4000, Function(i) i, Function(i) -i, 400)
+                File.WriteAllText(empty, "")
+                ' The Degug menu's reader, then the one that reads each recording.
+                For Each read As Action(Of String) In {
+                        Sub(file) Click(form, "Read_Wave_File_MenuItem", file),
+                        Sub(file)
+                            SetField(form, "PathWaveFile", file)
+                            Dim ierr As Integer
+                            form.Read_Wave_File_auto(ierr)
+                            Assert.Equal(0, ierr)
+                        End Sub}
+                    For Each wave In {fast, slow}
+                        read(wave)
+                        Dim frames = If(wave = fast, 9600, 400)
+                        Assert.Equal(If(wave = fast, 96000.0, 4000.0), GetField(form, "s_rate"))
+                        Assert.Equal(CLng(frames), GetField(form, "n_of_data"))
+                        Dim data = Array2(form, "wave_d")
+                        Assert.Equal(frames - 1.0, data(frames, 1) - data(1, 1))
+                        Assert.Equal(1.0 - frames, data(frames, 2) - data(1, 2))
+                        Assert.Equal(If(wave = fast, 8000.0, 4000.0), GetField(form, "s_rate_R"))
+                        Assert.Equal(If(wave = fast, 800L, 400L), GetField(form, "n_of_data_R"))
+                    Next
+                Next
+
+                ' A missing or an empty file is refused, and the program goes on.
+                Click(form, "Read_Wave_File_MenuItem", Path.Combine(Folder, "none.wav"))
+                Assert.Contains(Said, Function(t) t.Contains("none.wav"))
+                Click(form, "Read_Wave_File_MenuItem", empty)
+                Assert.Equal(400L, GetField(form, "n_of_data"))
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub Test_LPF_fills_the_resampled_data()
         Sta(Sub()
                 Dim form = StartForm()

@@ -141,17 +141,29 @@ Public Module Harness
     ''' </summary>
     Public Function RecorderInput(ch1 As Func(Of Integer, Double), ch2 As Func(Of Integer, Double), frames As Integer) As String
         Dim file = Path.Combine(Path.GetTempPath(), "input_" & Guid.NewGuid().ToString("N") & ".wav")
-        Using w As New BinaryWriter(IO.File.Create(file))
-            w.Write("RIFF".ToCharArray()) : w.Write(36 + frames * 4) : w.Write("WAVEfmt ".ToCharArray())
-            w.Write(16) : w.Write(CShort(1)) : w.Write(CShort(2)) : w.Write(44100) : w.Write(44100 * 4)
-            w.Write(CShort(4)) : w.Write(CShort(16)) : w.Write("data".ToCharArray()) : w.Write(frames * 4)
-            For i = 0 To frames - 1
-                w.Write(CShort(ch1(i))) : w.Write(CShort(ch2(i)))
-            Next
-        End Using
+        WriteWave(file, 44100, ch1, ch2, frames)
         Environment.SetEnvironmentVariable("WINMM_STUB_INPUT", file)
         Return file
     End Function
+
+    ''' <summary>
+    ''' Writes a 16-bit stereo wave file; with other chunks, a LIST chunk comes before the data and
+    ''' the data ends in half a frame.
+    ''' </summary>
+    Public Sub WriteWave(file As String, rate As Integer, ch1 As Func(Of Integer, Double), ch2 As Func(Of Integer, Double), frames As Integer, Optional otherChunks As Boolean = False)
+        Dim more = If(otherChunks, 16, 0)
+        Using w As New BinaryWriter(IO.File.Create(file))
+            w.Write("RIFF".ToCharArray()) : w.Write(36 + more + frames * 4) : w.Write("WAVEfmt ".ToCharArray())
+            w.Write(16) : w.Write(CShort(1)) : w.Write(CShort(2)) : w.Write(rate) : w.Write(rate * 4)
+            w.Write(CShort(4)) : w.Write(CShort(16))
+            If otherChunks Then w.Write("LIST".ToCharArray()) : w.Write(5) : w.Write("INFOa_".ToCharArray())
+            w.Write("data".ToCharArray()) : w.Write(frames * 4 + more \ 8)
+            For i = 0 To frames - 1
+                w.Write(CShort(ch1(i))) : w.Write(CShort(ch2(i)))
+            Next
+            If otherChunks Then w.Write(CShort(7))
+        End Using
+    End Sub
 
     Public Function Tone(freq As Double, amplitude As Double) As Func(Of Integer, Double)
         Return Function(i) amplitude * Math.Sin(2 * Math.PI * freq * i / 44100)

@@ -360,7 +360,7 @@ error_process:
     Private Sub Measurement_Period_Factor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Measurement_Period_Factor.Click
         Dim input_str As String
         input_str = InputBox("New measurement period factor.", "Change measurement period factor", measurement_period)
-        If input_str = "" Then Exit Sub
+        If Not IsNumeric(input_str) Then Exit Sub
         measurement_period = CDbl(input_str)
         If trigger_switch = 1 Then
             ' Interval is the duration of 2048 resampled samples times the factor, e.g. 2048 /

@@ -309,11 +309,10 @@ Partial Public Class Form1
         Dim nFile As Long
         Dim idOtp As Long
         nFilePrint = InputBox("N of output data", "Fileout wave data", "2048")
-        If nFilePrint = "" Then
+        If Not IsNumeric(nFilePrint) Then
             Exit Sub
         Else
-            ' CLng raises an exception on text that is not numeric. nFile should not exceed
-            ' n_of_data.
+            ' nFile should not exceed n_of_data.
             nFile = CLng(nFilePrint)
             If mono_ste = 2 Then
                 ' Rows 1 to 7 carry a label and value in their first two columns beside the first

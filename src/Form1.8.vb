@@ -514,13 +514,13 @@ Partial Public Class Form1
         Dim temp_new As String
 
         temp_new = InputBox("Temperature [deg]", "Temperature setting", temp)
-        If temp_new <> "" Then
+        If IsNumeric(temp_new) Then
             temp = CDbl(temp_new)
         End If
         Temperature_setting.Text = "Temperature " & temp & " [deg]"
         ' The speed of sound is linear in temperature. At 20 deg this gives 331.5 + 12.2 = 343.7
-        ' m/s. Cancel returns "", which keeps the old temperature, but sound_c is still
-        ' recomputed. Non-numeric input makes CDbl throw.
+        ' m/s. Cancel returns "", which like non-numeric input keeps the old temperature, but
+        ' sound_c is still recomputed.
         sound_c = 331.5 + 0.61 * temp
     End Sub
 
@@ -528,10 +528,10 @@ Partial Public Class Form1
         Dim Dist_new As String
 
         Dist_new = InputBox("Mic distance [m]", "Mic distance setting", Diatance_mic)
-        If Dist_new = "" Then
+        If Not IsNumeric(Dist_new) Then
         Else
-            ' The string is converted implicitly to Double. An empty input leaves the distance
-            ' unchanged.
+            ' The string is converted implicitly to Double. An empty or non-numeric input leaves
+            ' the distance unchanged.
             Diatance_mic = Dist_new
             Mic_Diatance_setting.Text = "Mic distance " & Diatance_mic & " [m]"
         End If

@@ -18,8 +18,11 @@ Public Class DebugMenuTests
                 Dim wave_d = Array2(form, "wave_d")
                 Assert.Contains(rows, Function(r) r(0) = "500" AndAlso r(2) = CStr(wave_d(500, 1)) AndAlso r(3) = CStr(wave_d(500, 2)))
 
+                Click(form, "FileoutWaveData", "all")
+                Dim before = MessageRows().Length
                 Click(form, "FileoutWaveData", "20")
                 rows = MessageRows()
+                Assert.Equal(before + 22, rows.Length)
                 Dim top = Array.FindLastIndex(rows, Function(r) r(0) = "Sampling rate [Hz]")
                 ' The rows, then the "Fileout" line that wrote them.
                 Assert.Equal(22, rows.Length - top)

@@ -61,6 +61,8 @@ Partial Public Class Form1
             '------------------------------------------------------------------
             max_FFT(1) = Abs_FFT(1, 1)
             max_FFT(2) = Abs_FFT(1, 2)
+            max_FFT_freq(1) = Freq_FFT(1)
+            max_FFT_freq(2) = Freq_FFT(1)
             min_abs_wfft = Abs_FFT(1, 1)
             For i = 1 To 1024 Step 1
                 If max_FFT(1) < Abs_FFT(i, 1) Then

@@ -459,6 +459,8 @@ Partial Public Class Form1
         ' curves use one dB axis.
         max_FFT(1) = Abs_FFT(1, 1)
         max_FFT(2) = Abs_FFT(1, 2)
+        max_FFT_freq(1) = Freq_FFT(1)
+        max_FFT_freq(2) = Freq_FFT(1)
 
         min_val = Abs_FFT(1, 1)
 
@@ -549,14 +551,15 @@ Partial Public Class Form1
         count_Pts = 0
         sc_x = CLng(i * p2_Lx / WaveSize)
         ' Log_scale_min_val maps to the bottom (p2_Ly + 1) and Log_scale_max_val to the top (1).
-        ' With min -20 dB, range 60 and a bin at 10 dB, the point sits at mid-height.
-        sc_y = p2_Ly - CLng(sc_dy * (20 * Log10(Abs_FFT(i, 1)) - Log_scale_min_val) / Log_scale_range) + 1
+        ' With min -20 dB, range 60 and a bin at 10 dB, the point sits at mid-height. A bin
+        ' under zero (1e-11) is drawn at -220 dB, below the bottom.
+        sc_y = p2_Ly - CLng(sc_dy * (20 * Log10(Math.Max(Abs_FFT(i, 1), zero)) - Log_scale_min_val) / Log_scale_range) + 1
         freq_Pts(count_Pts).X = sc_x
         freq_Pts(count_Pts).Y = sc_y
 
         For i = 2 To FFTWaveSize / 2
             sc_x = CLng(i * p2_Lx / WaveSize)
-            sc_y = p2_Ly - CLng(sc_dy * (20 * Log10(Abs_FFT(i, 1)) - Log_scale_min_val) / Log_scale_range) + 1
+            sc_y = p2_Ly - CLng(sc_dy * (20 * Log10(Math.Max(Abs_FFT(i, 1), zero)) - Log_scale_min_val) / Log_scale_range) + 1
             count_Pts = count_Pts + 1
             freq_Pts(count_Pts).X = sc_x
             freq_Pts(count_Pts).Y = sc_y
@@ -568,13 +571,13 @@ Partial Public Class Form1
         i = 1 ' first point
         count_Pts = 0
         sc_x = CLng(i * p2_Lx / WaveSize)
-        sc_y = p2_Ly - CLng(sc_dy * (20 * Log10(Abs_FFT(i, 2)) - Log_scale_min_val) / Log_scale_range) + 1
+        sc_y = p2_Ly - CLng(sc_dy * (20 * Log10(Math.Max(Abs_FFT(i, 2), zero)) - Log_scale_min_val) / Log_scale_range) + 1
         freq_Pts(count_Pts).X = sc_x
         freq_Pts(count_Pts).Y = sc_y
 
         For i = 2 To FFTWaveSize / 2
             sc_x = CLng(i * p2_Lx / WaveSize)
-            sc_y = p2_Ly - CLng(sc_dy * (20 * Log10(Abs_FFT(i, 2)) - Log_scale_min_val) / Log_scale_range) + 1
+            sc_y = p2_Ly - CLng(sc_dy * (20 * Log10(Math.Max(Abs_FFT(i, 2), zero)) - Log_scale_min_val) / Log_scale_range) + 1
             count_Pts = count_Pts + 1
             freq_Pts(count_Pts).X = sc_x
             freq_Pts(count_Pts).Y = sc_y

@@ -33,6 +33,13 @@ Public Class AnalysisTests
                 MeasureOnce(form)
                 Assert.EndsWith(" [dB]", Item(Of Label)(form, "Label3").Text)
                 Near(1000, CType(GetField(form, "max_FFT_freq"), Double())(1), 4.31)
+
+                ' A silent channel has bins of exactly zero, below the dB scale: the spectrum is still drawn.
+                Dim shown = Item(Of PictureBox)(form, "PictureBox2").Image
+                RecorderInput(Tone(1000, 8000), Function(i) 0, 88200)
+                MeasureOnce(form)
+                Assert.NotSame(shown, Item(Of PictureBox)(form, "PictureBox2").Image)
+                Near(1000, CType(GetField(form, "max_FFT_freq"), Double())(1), 4.31)
             End Sub)
     End Sub
 

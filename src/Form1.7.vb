@@ -389,8 +389,8 @@ Partial Public Class Form1
 
         Dim i As Integer
         For i = 1 To FFTWaveSize / 2
-            ' SI_overall and theta are single values, so every row repeats them.
-            pr(0, i, Freq_FFT(i), Re_FFT(i, 1), Im_FFT(i, 1), Abs_FFT(i, 1), Ang_FFT(i, 1), Re_FFT(i, 2), Im_FFT(i, 2), Abs_FFT(i, 2), Ang_FFT(i, 2), SI_overall, theta)
+            ' theta and SI_overall are single values, so every row repeats them.
+            pr(0, i, Freq_FFT(i), Re_FFT(i, 1), Im_FFT(i, 1), Abs_FFT(i, 1), Ang_FFT(i, 1), Re_FFT(i, 2), Im_FFT(i, 2), Abs_FFT(i, 2), Ang_FFT(i, 2), theta, SI_overall)
         Next i
 
     End Sub

@@ -44,6 +44,13 @@ Public Class FileoutTests
                 Dim si = Array2(form, "Abs_FFT")
                 CheckExport(form, "Fileout_Sound_Intensity_Data", 4, Function(i) si(i, 1))
                 Assert.Equal(CStr(GetField(form, "SI_overall")), Export("Re-sampling rate [Hz]")(3)(1))
+
+                ' The per-bin listing puts each value under its own heading.
+                form.print_SI_data("SI")
+                Click(form, "Fileout_Click")
+                Dim listing = Export("i")
+                Assert.Equal({"theta", "SI_overall"}, listing(0).Skip(10).Take(2))
+                Assert.Equal({CStr(GetField(form, "theta")), CStr(GetField(form, "SI_overall"))}, listing(1).Skip(10).Take(2))
             End Sub)
     End Sub
 

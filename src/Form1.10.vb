@@ -55,7 +55,9 @@ Partial Public Class Form1
             myBrush.Color = myCol2
             g1.DrawString("Transfer function skipped.", Me.Font, myBrush, 1, 10)
             g2.DrawString("Transfer function skipped.", Me.Font, myBrush, 1, 10)
+            If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
             PictureBox2.Image = myBM1
+            If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()
             PictureBox3.Image = myBM2
 
 
@@ -92,9 +94,11 @@ Partial Public Class Form1
                 myBrush.Color = myCol2
                 g1.DrawString("Max value < 0, Transfer function skipped Log scale.", Me.Font, myBrush, 1, 10)
                 g2.DrawString("Max value < 0, Transfer function skipped Log scale.", Me.Font, myBrush, 1, 10)
+                If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
                 PictureBox2.Image = myBM1
+                If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()
                 PictureBox3.Image = myBM2
-
+                g1.Dispose() : g2.Dispose() : g3.Dispose()
                 Exit Sub
 
             End If
@@ -155,6 +159,7 @@ Partial Public Class Form1
             Next
             g1.DrawLines(myPen, Ps1)
 
+            If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
             PictureBox2.Image = myBM1
 
             ' Transfer funciton - phase
@@ -190,6 +195,7 @@ Partial Public Class Form1
             myPen.Color = myCol15
             g2.DrawLine(myPen, 0, CSng(p), CSng(p3_Lx), CSng(p))
 
+            If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()
             PictureBox3.Image = myBM2
 
             ' A4 picturebox
@@ -207,11 +213,11 @@ Partial Public Class Form1
             Next
             g3.DrawLines(myPen, Ps3)
 
+            If PictureBox4.Image IsNot Nothing Then PictureBox4.Image.Dispose()
             PictureBox4.Image = myBM3
 
         End If
-
-
+        g1.Dispose() : g2.Dispose() : g3.Dispose()
     End Sub
 
     Private Sub Fileout_Transfer_Function_Data_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Fileout_Transfer_Function_Data.Click

@@ -53,7 +53,9 @@ Partial Public Class Form1
             myBrush.Color = myCol2
             Call FFT_Grh.DrawString("FFT skipped.", Font, myBrush, 1, 10)
             Call Time_scale_Grh.DrawString("FFT skipped.", Font, myBrush, 1, 10)
+            If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
             PictureBox2.Image = FFT_Bmp
+            If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()
             PictureBox3.Image = Time_scale_Bmp
         Else
             '------------------------------------------------------------------
@@ -97,7 +99,9 @@ Partial Public Class Form1
                 myBrush.Color = myCol2
                 Call FFT_Grh.DrawString("Max value < 1, FFT skipped.", Font, myBrush, 1, 10)
                 Call Time_scale_Grh.DrawString("Max value < 1, FFT skipped.", Font, myBrush, 1, 10)
+                If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
                 PictureBox2.Image = FFT_Bmp
+                If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()
                 PictureBox3.Image = Time_scale_Bmp
             Else
                 Call set_linear_scale_val(max_abs_wfft, min_abs_wfft, max, min)
@@ -196,6 +200,7 @@ Partial Public Class Form1
                     Call Time_scale_Grh.DrawString("Averaging finished", Font, myBrush, 1, 1)
                 End If
 
+                If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
                 PictureBox2.Image = FFT_Bmp
 
                 myPen.Color = myCol7
@@ -234,6 +239,7 @@ Partial Public Class Form1
                     p2(k).Y = py
                 Next i
                 Call Time_scale_Grh.DrawLines(myPen, p2)
+                If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()
                 PictureBox3.Image = Time_scale_Bmp
 
                 '------------------------------------------------------
@@ -259,9 +265,13 @@ Partial Public Class Form1
                     p3(k).Y = i - 1
                 Next i
                 Call Indicator_Grh.DrawLines(myPen, p3)
+                If PictureBox4.Image IsNot Nothing Then PictureBox4.Image.Dispose()
                 PictureBox4.Image = Indicator_Bmp
             End If    'max_abs_wfft < 1
         End If
+        FFT_Grh.Dispose()
+        Time_scale_Grh.Dispose()
+        Indicator_Grh.Dispose()
     End Sub
 
 
@@ -594,8 +604,10 @@ Partial Public Class Form1
                 myBrush.Color = myCol0
                 grh.DrawString("Overrange!" & vbCrLf & "Turn down the volume!", Alert_font, myBrush, 1, 10)
             End If
+            If PictureBox1.Image IsNot Nothing Then PictureBox1.Image.Dispose()
             PictureBox1.Image = data_bmp
         End If
+        grh.Dispose()
     End Sub
 
     Private Sub Averaging_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Averaging.Click

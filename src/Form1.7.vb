@@ -449,8 +449,11 @@ Partial Public Class Form1
             myBrush.Color = myCol2
             grp2.DrawString("FFT skipped Log scale.", Font, myBrush, 1, 10)
             grp3.DrawString("FFT skipped Log scale.", Font, myBrush, 1, 10)
+            If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
             PictureBox2.Image = bmp2
+            If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()
             PictureBox3.Image = bmp3
+            grp2.Dispose() : grp3.Dispose() : grp4.Dispose()
             Exit Sub
         End If
 
@@ -496,9 +499,11 @@ Partial Public Class Form1
             myBrush.Color = myCol2
             grp2.DrawString("Max value is zero, FFT skipped Log scale.", Font, myBrush, 1, 10)
             grp3.DrawString("Max value is zero, FFT skipped Log scale.", Font, myBrush, 1, 10)
+            If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
             PictureBox2.Image = bmp2
+            If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()
             PictureBox3.Image = bmp3
-
+            grp2.Dispose() : grp3.Dispose() : grp4.Dispose()
             Exit Sub
         End If
 
@@ -599,6 +604,7 @@ Partial Public Class Form1
 
         End If
 
+        If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
         PictureBox2.Image = bmp2
 
 
@@ -643,6 +649,7 @@ Partial Public Class Form1
             ang_Pts(count_Pts).Y = sc_y
         Next i
         grp3.DrawLines(myPen, ang_Pts)
+        If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()
         PictureBox3.Image = bmp3
 
         ' Draw SI indicator ----
@@ -675,8 +682,9 @@ Partial Public Class Form1
         Next dd
 
         grp4.DrawLines(myPen, max_bar)
+        If PictureBox4.Image IsNot Nothing Then PictureBox4.Image.Dispose()
         PictureBox4.Image = bmp4
-
+        grp2.Dispose() : grp3.Dispose() : grp4.Dispose()
     End Sub
 
     Private Sub LogScale_Click(sender As Object, e As EventArgs) Handles LogScale.Click

@@ -59,7 +59,9 @@ Partial Public Class Form1
                 myBrush.Color = myCol2
                 g2.DrawString("Sound intensity skipped.", Me.Font, myBrush, 1, 10)
                 g3.DrawString("Sound intensity skipped.", Me.Font, myBrush, 1, 10)
+                If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
                 PictureBox2.Image = myImage2
+                If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()
                 PictureBox3.Image = myImage3
             Else
                 j = 2
@@ -156,6 +158,7 @@ Partial Public Class Form1
                 Next j
                 myPen.Color = myCol15
                 g2.DrawLine(myPen, 0, zeroline, p2_Lx, zeroline)
+                If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
                 PictureBox2.Image = myImage2
 
                 g3.Clear(myCol12)
@@ -182,6 +185,7 @@ Partial Public Class Form1
                 Next j
                 myPen.Color = myCol15
                 g3.DrawLine(myPen, 0, zeroline3, p3_Lx, zeroline3)
+                If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()
                 PictureBox3.Image = myImage3
 
                 g4.Clear(myCol12)
@@ -208,9 +212,10 @@ Partial Public Class Form1
                     myPoint_i(array_i).Y = j - 1
                 Next j
                 g4.DrawLines(myPen, myPoint_i)
+                If PictureBox4.Image IsNot Nothing Then PictureBox4.Image.Dispose()
                 PictureBox4.Image = myImage4
             End If
-
+        g2.Dispose() : g3.Dispose() : g4.Dispose()
     End Sub
 
     ''' <summary>
@@ -453,7 +458,9 @@ Partial Public Class Form1
             myBrush.Color = myCol2
             g2.DrawString("Transfer function skipped.", Me.Font, myBrush, 1, 10)
             g3.DrawString("Transfer function skipped.", Me.Font, myBrush, 1, 10)
+            If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
             PictureBox2.Image = myImage2
+            If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()
             PictureBox3.Image = myImage3
         Else
 
@@ -533,6 +540,7 @@ Partial Public Class Form1
                 Next j
                 ' junk_point holds exactly 1024 points, indices 0 to 1023, one per bin 1 to 1024.
                 g2.DrawLines(myPen, junk_point)
+                If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
                 PictureBox2.Image = myImage2
 
                 g3.Clear(myCol12)   ' 背景色を２で塗りなおし
@@ -566,6 +574,7 @@ Partial Public Class Form1
                 g3.DrawLines(myPen, junk_point3)
                 myPen.Color = myCol15
                 g3.DrawLine(myPen, 0, zerolinef, p3_Lx, zerolinef)
+                If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()
                 PictureBox3.Image = myImage3
 
                 g4.Clear(myCol12)
@@ -591,9 +600,11 @@ Partial Public Class Form1
 
                 Next j
                 g4.DrawLines(myPen, myPoint_i)
+                If PictureBox4.Image IsNot Nothing Then PictureBox4.Image.Dispose()
                 PictureBox4.Image = myImage4
             End If
         End If
+        g2.Dispose() : g3.Dispose() : g4.Dispose()
     End Sub
 
 End Class

@@ -15,6 +15,11 @@ Public Class MeasureTests
                 Dim peak = CType(GetField(form, "max_FFT_freq"), Double())
                 Assert.InRange(peak(1), 1000 - 4.31, 1000 + 4.31)
                 Assert.InRange(peak(2), 1000 - 4.31, 1000 + 4.31)
+                ' Each redraw frees the pictures it replaces.
+                Dim shown = {"PictureBox1", "PictureBox2"}.Select(Function(b) Item(Of PictureBox)(form, b).Image).ToArray()
+                form.Display_all_trangent_data(GetField(form, "trigger_point"))
+                form.Display_freq(1, 2)
+                Assert.All(shown, Sub(image) Assert.Throws(Of ArgumentException)(Function() image.Width))
                 Assert.Equal("Stop", Item(Of Button)(form, "Measure").Text)
                 Click(form, "Measure")
                 Assert.False(Item(Of Timer)(form, "Timer1").Enabled)

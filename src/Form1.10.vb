@@ -432,7 +432,7 @@ Partial Public Class Form1
                 min_y = 0.0
             Else
                 ' max_y<>0
-                min_y = max_y * 0.9
+                min_y = max_y - Math.Abs(max_y) * 0.1
             End If
 
         End If

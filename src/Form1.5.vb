@@ -267,7 +267,7 @@ L1:
 
 
         'check
-        If n_of_data_R - st_point < 2049 Then
+        If n_of_data_R - st_point < 2047 Then
             msg = "Wrong start point" + vbNewLine + vbNewLine
             msg = msg + "n_of_data_R = " + CStr(n_of_data_R) + vbNewLine
             msg = msg + "st_point = " + CStr(st_point)

@@ -467,12 +467,12 @@ Partial Public Class Form1
                 Dim AR1, AR2 As Double
                 AR1 = Math.Sqrt(Re_FFT(j, 1) ^ 2 + Im_FFT(j, 1) ^ 2)
                 AR2 = Math.Sqrt(Re_FFT(j, 2) ^ 2 + Im_FFT(j, 2) ^ 2)
-                ' When either channel is almost silent, bin j gets zero intensity and the angle
-                ' marker 999. SI_costh(j) is not written in that case, so it keeps its value from
-                ' the previous call.
+                ' When either channel is almost silent, bin j gets zero intensity, the angle
+                ' marker 999 and a zero cosine.
                 If Math.Abs(AR1 * AR2) < zero Then
                     Abs_FFT(j, 1) = 0.0
                     Ang_FFT(j, 1) = 999
+                    SI_costh(j) = 0.0
                 Else
                     Dim AIS, x, th_r As Double
 

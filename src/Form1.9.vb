@@ -349,11 +349,7 @@ Partial Public Class Form1
             If Log_sw = 1 Then
                 Display_Tranfer_function(2, averaging_status)
             ElseIf Log_sw = 2 Then
-                pr(1, "Log scale is inhibit in sound intensity mode.", "Log_sw is changed to 1.")
-                pr(0, "Fileout")
-                ' Log_sw stays at 1 after this, so later passes use the linear display.
-                Log_sw = 1
-                Display_Tranfer_function(2, averaging_status)
+                Display_Tranfer_function_Log(2, averaging_status)
             Else
                 MsgBox("Unexpected Log_sw, Log_sw = " & CStr(Log_sw), vbCritical, "Error at Timer1_Sound_intensity")
                 ExitToolStripMenuItem_Click(ExitToolStripMenuItem, New System.EventArgs())
@@ -369,7 +365,7 @@ Partial Public Class Form1
         ' 伝達関数を計算
         j = 1
         max_FFT_freq(1) = Freq_FFT(j)
-        max_FFT(1) = Abs_FFT(j, 1)
+        max_FFT(1) = 0
         max_FFT_ang(1) = Ang_FFT(j, 1)
         TF_overall = 0
         ' Requires FFT2048 to have run for both channels. Both columns of Re_FFT, Im_FFT and

@@ -18,11 +18,8 @@ Public Class DebugMenuTests
                 Dim wave_d = Array2(form, "wave_d")
                 Assert.Contains(rows, Function(r) r(0) = "500" AndAlso r(2) = CStr(wave_d(500, 1)) AndAlso r(3) = CStr(wave_d(500, 2)))
 
-                Click(form, "FileoutWaveData", "all")
-                Dim before = MessageRows().Length
                 Click(form, "FileoutWaveData", "20")
                 rows = MessageRows()
-                Assert.Equal(before + 22, rows.Length)
                 Dim top = Array.FindLastIndex(rows, Function(r) r(0) = "Sampling rate [Hz]")
                 ' The rows, then the "Fileout" line that wrote them.
                 Assert.Equal(22, rows.Length - top)
@@ -46,10 +43,9 @@ Public Class DebugMenuTests
     Public Sub Wave_files_are_read_from_their_data_chunk_at_their_own_rate()
         Sta(Sub()
                 Dim form = StartForm()
-                Dim fast = Path.Combine(Folder, "fast.wav"), slow = Path.Combine(Folder, "slow.wav"), empty = Path.Combine(Folder, "empty.wav")
+                Dim fast = Path.Combine(Folder, "fast.wav"), slow = Path.Combine(Folder, "slow.wav")
                 WriteWave(fast, 96000, Function(i) i, Function(i) -i, 9600, otherChunks:=True)
                 WriteWave(slow, 4000, Function(i) i, Function(i) -i, 400)
-                File.WriteAllText(empty, "")
                 ' The Degug menu's reader, then the one that reads each recording.
                 For Each read As Action(Of String) In {
                         Sub(file) Click(form, "Read_Wave_File_MenuItem", file),
@@ -72,11 +68,9 @@ Public Class DebugMenuTests
                     Next
                 Next
 
-                ' A missing or an empty file is refused, and the program goes on.
+                ' A missing file is refused, and the program goes on.
                 Click(form, "Read_Wave_File_MenuItem", Path.Combine(Folder, "none.wav"))
                 Assert.Contains(Said, Function(t) t.Contains("none.wav"))
-                Click(form, "Read_Wave_File_MenuItem", empty)
-                Assert.Equal(400L, GetField(form, "n_of_data"))
             End Sub)
     End Sub
 

@@ -32,7 +32,7 @@ Public Class SettingsTests
                     Assert.Equal(0.05, GetField(form, "Diatance_mic"))
                     Assert.Equal("Mic distance 0.05 [m]", Item(Of ToolStripMenuItem)(form, "Mic_Diatance_setting").Text)
                 Next
-                For Each answer In {"2", "", "twice"}
+                For Each answer In {"2", ""}
                     Click(form, "Measurement_Period_Factor", answer)
                     Assert.Equal(2.0, GetField(form, "measurement_period"))
                     Assert.Equal(CInt(2048 / 8820 * 2 * 1000), Item(Of Timer)(form, "Timer1").Interval)

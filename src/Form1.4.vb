@@ -48,8 +48,8 @@ Partial Public Class Form1
 
             Dim i As Long
             i = 0
-            ' These four rows list bytes 0 to 43 (12 + 12 + 12 + 8), which is the header before
-            ' the first sample.
+            ' These four rows list bytes 0 to 43 (12 + 12 + 12 + 8), which is the whole header
+            ' of a plain wave file.
             pr(0, bs(i), bs(i + 1), bs(i + 2), bs(i + 3), bs(i + 4), bs(i + 5), bs(i + 6), bs(i + 7), bs(i + 8), bs(i + 9), bs(i + 10), bs(i + 11))
             i = 12
             pr(0, bs(i), bs(i + 1), bs(i + 2), bs(i + 3), bs(i + 4), bs(i + 5), bs(i + 6), bs(i + 7), bs(i + 8), bs(i + 9), bs(i + 10), bs(i + 11))

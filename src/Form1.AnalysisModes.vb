@@ -144,7 +144,7 @@ Partial Public Class Form1
 
         ' An FFT needs 2048 samples after the trigger. With fewer, the previous result is
         ' displayed again with mode 2 and nothing is accumulated.
-        If n_of_data_R - trigger_point > 2 ^ 11 Then
+        If n_of_data_R - trigger_point > FFTWaveSize Then
             ' averaging_status 2 is a single measurement, 1 means averaging is running, and 3 is
             ' set only for the final display of an average.
             If averaging_status = 2 Then
@@ -168,7 +168,7 @@ Partial Public Class Form1
 
                     ' The sums must be zero before the first averaged frame, and nothing in this
                     ' routine clears them.
-                    For j = 1 To 1024
+                    For j = 1 To WaveSize
                         Abs_FFT_ave(j, 1) = Abs_FFT_ave(j, 1) + Abs_FFT(j, 1)
                         Abs_FFT_ave(j, 2) = Abs_FFT_ave(j, 2) + Abs_FFT(j, 2)
                         Re_FFT_ave(j, 1) = Re_FFT_ave(j, 1) + Re_FFT(j, 1)
@@ -181,7 +181,7 @@ Partial Public Class Form1
                     Overall_FFT_sum(2) += Overall_FFT(2)   '2012/08/20
 
                     a = CDbl(averaging_count)
-                    For jj = 1 To 1024
+                    For jj = 1 To WaveSize
                         Abs_FFT(jj, 1) = Abs_FFT_ave(jj, 1) / a
                         Abs_FFT(jj, 2) = Abs_FFT_ave(jj, 2) / a
                         Re_FFT(jj, 1) = Re_FFT_ave(jj, 1) / a
@@ -211,7 +211,7 @@ Partial Public Class Form1
                     FFT2048(trigger_point, 1)
                     FFT2048(trigger_point, 2)
 
-                    For jjj = 1 To 1024
+                    For jjj = 1 To WaveSize
                         Abs_FFT_ave(jjj, 1) = Abs_FFT_ave(jjj, 1) + Abs_FFT(jjj, 1)
                         Abs_FFT_ave(jjj, 2) = Abs_FFT_ave(jjj, 2) + Abs_FFT(jjj, 2)
                         Re_FFT_ave(jjj, 1) = Re_FFT_ave(jjj, 1) + Re_FFT(jjj, 1)
@@ -223,7 +223,7 @@ Partial Public Class Form1
                     Overall_FFT_sum(2) += Overall_FFT(2)   '2012/08/20
 
                     a = CDbl(averaging_count)
-                    For jjjj = 1 To 1024
+                    For jjjj = 1 To WaveSize
                         Abs_FFT(jjjj, 1) = Abs_FFT_ave(jjjj, 1) / a
                         Abs_FFT(jjjj, 2) = Abs_FFT_ave(jjjj, 2) / a
                         Re_FFT(jjjj, 1) = Re_FFT_ave(jjjj, 1) / a
@@ -278,7 +278,7 @@ Partial Public Class Form1
 
         averaging_finished = 0
 
-        If n_of_data_R - trigger_point > 2 ^ 11 Then
+        If n_of_data_R - trigger_point > FFTWaveSize Then
             If averaging_status = 2 Then
                 FFT2048(trigger_point, 1)
                 FFT2048(trigger_point, 2)
@@ -321,7 +321,7 @@ Partial Public Class Form1
                     cos_theta_history(1) = cos_theta
                     '2012/08/20
 
-                    For j = 1 To 1024
+                    For j = 1 To WaveSize
                         Abs_FFT_ave(j, 1) = Abs_FFT_ave(j, 1) + Abs_FFT(j, 1)
                         Ang_FFT_ave(j, 1) = Ang_FFT_ave(j, 1) + Ang_FFT(j, 1)
                         SI_costh_ave(j) = SI_costh_ave(j) + SI_costh(j)
@@ -339,7 +339,7 @@ Partial Public Class Form1
                     cos_theta = cos_theta_sum / a   '2012/08/20
 
                     '2011/4/25
-                    For jj = 1 To 1024
+                    For jj = 1 To WaveSize
                         Abs_FFT(jj, 1) = Abs_FFT_ave(jj, 1) / a
                         SI_costh(jj) = SI_costh_ave(jj) / a
                         ' Per-bin angles come from the averaged cosine, not from averaging angles.
@@ -369,7 +369,7 @@ Partial Public Class Form1
                     cos_theta_history(1) = cos_theta
                     '2012/08/20
 
-                    For j = 1 To 1024
+                    For j = 1 To WaveSize
                         Abs_FFT_ave(j, 1) = Abs_FFT_ave(j, 1) + Abs_FFT(j, 1)
                         SI_costh_ave(j) = SI_costh_ave(j) + SI_costh(j)
                     Next j
@@ -384,7 +384,7 @@ Partial Public Class Form1
                     cos_theta = cos_theta_sum / a   '2012/08/20
 
                     '2011/4/25
-                    For jjj = 1 To 1024
+                    For jjj = 1 To WaveSize
                         Abs_FFT(jjj, 1) = Abs_FFT_ave(jjj, 1) / a
                         SI_costh(jjj) = SI_costh_ave(jjj) / a
                         Ang_FFT(jjj, 1) = Arc_cosine(SI_costh(jjj))
@@ -440,7 +440,7 @@ Partial Public Class Form1
         j = 1
         jj = j
         FFT_max_abs = Math.Abs(Abs_FFT(j, 1))
-        For j = 2 To 1024
+        For j = 2 To WaveSize
             ' Only bins strictly above the limit can become the peak. Both channels compete, and
             ' the larger one wins.
             If Freq_FFT(j) > Freq_limit_SI Then
@@ -455,7 +455,7 @@ Partial Public Class Form1
             End If
         Next
         SI_overall = 0.0            '2012/07/20
-        For j = 1 To 1024
+        For j = 1 To WaveSize
             ' Bins strictly below the limit are zeroed. A bin exactly at the limit is still
             ' processed but can never be the peak.
             If Freq_FFT(j) < Freq_limit_SI Then

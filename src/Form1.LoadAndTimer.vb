@@ -91,8 +91,8 @@ Partial Public Class Form1
 
         ' Bin width is 8820 / 2048, about 4.307 Hz. The 1024 bins run from 0 Hz up to about 4402
         ' Hz, just under half the working rate.
-        d_freq_R = s_rate_R / 2048
-        For i = 1 To 1024
+        d_freq_R = s_rate_R / FFTWaveSize
+        For i = 1 To WaveSize
             Freq_FFT(i) = (i - 1) * d_freq_R
             ' Log10(0) is undefined, so the 0 Hz bin gets a gain of 1.
             If i = 1 Then         'for 0Hz
@@ -131,11 +131,11 @@ Partial Public Class Form1
         sw_alert_44100Hz = 0
 
         If trigger_switch = 1 Then
-            Timer1.Interval = 3 * CInt((s_dt_R * 2048) * measurement_period * 1000)
+            Timer1.Interval = 3 * CInt((s_dt_R * FFTWaveSize) * measurement_period * 1000)
         Else
             ' 2048 samples at 8820 Hz last 0.2322 s. Times 1.4 that gives an interval of 325 ms,
             ' and with the trigger on it becomes 3 * 325 = 975 ms.
-            Timer1.Interval = CInt((s_dt_R * 2048) * measurement_period * 1000)
+            Timer1.Interval = CInt((s_dt_R * FFTWaveSize) * measurement_period * 1000)
         End If
 
         Measurement_Period_Factor.Text = "Measurement period factor " & CStr(measurement_period) & " [-]"

@@ -365,9 +365,9 @@ error_process:
         If trigger_switch = 1 Then
             ' Interval is the duration of 2048 resampled samples times the factor, e.g. 2048 /
             ' 44100 s x 1 ≈ 46 ms; it is tripled while triggering.
-            Timer1.Interval = 3 * CInt(s_dt_R * 2 ^ 11 * measurement_period * 1000)
+            Timer1.Interval = 3 * CInt(s_dt_R * FFTWaveSize * measurement_period * 1000)
         Else
-            Timer1.Interval = CInt(s_dt_R * 2 ^ 11 * measurement_period * 1000)
+            Timer1.Interval = CInt(s_dt_R * FFTWaveSize * measurement_period * 1000)
         End If
         Measurement_Period_Factor.Text = "Measurement period factor " & measurement_period & " [-]"
     End Sub
@@ -427,7 +427,7 @@ error_process:
         U0_LP = 10000.0#
         t_f_No1 = 0.0 * dt
         fc_LP1 = 5000
-        t_LP = 2048 * dt
+        t_LP = FFTWaveSize * dt
         fc_LP2 = fc_LP1 + 50
         ' Frequency rises linearly by 50 Hz over 2048 samples, from 5000 Hz at t = 0 to 5050 Hz at
         ' t_LP.
@@ -486,7 +486,7 @@ error_process:
 
         ' 1023 bins of s_rate_R / 2048 Hz span p2_Lx pixels, e.g. at 44100 Hz the full width is
         ' about 22028 Hz and a click at mid-width gives about 11014 Hz.
-        freq = CInt(xpos * (s_rate_R / 2 ^ 11 * (2 ^ 10 - 1)) / p2_Lx)
+        freq = CInt(xpos * (s_rate_R / FFTWaveSize * (WaveSize - 1)) / p2_Lx)
         MsgBox(Format(freq, "0") & " [Hz]", Title:="Freaency")
 
 

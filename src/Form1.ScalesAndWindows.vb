@@ -30,8 +30,8 @@ Partial Public Class Form1
         Dim g1 As Graphics = Graphics.FromImage(myBM1)
         Dim g2 As Graphics = Graphics.FromImage(myBM2)
         Dim g3 As Graphics = Graphics.FromImage(myBM3)
-        Dim Ps1(1023) As Point
-        Dim Ps2(1023) As Point
+        Dim Ps1(WaveSize - 1) As Point
+        Dim Ps2(WaveSize - 1) As Point
         Dim Ps3(20) As Point
         Dim p_Lx As Long
         Dim p_Ly As Long
@@ -68,7 +68,7 @@ Partial Public Class Form1
             ' calculate max of TF and corrsp index
 
             ii = 1 : max_FFT(2) = Abs_FFT(ii, 2) : max_index = ii
-            For ii = 2 To 1024
+            For ii = 2 To WaveSize
                 If Math.Abs(max_FFT(2)) < Math.Abs(Abs_FFT(ii, 2)) Then max_FFT(2) = Abs_FFT(ii, 2) : max_index = ii
             Next
 
@@ -80,7 +80,7 @@ Partial Public Class Form1
             ' calculate maximum and minimum
             max_data = Abs_FFT(1, 1)
             min_data = Abs_FFT(1, 1)
-            For ii = 2 To 1024
+            For ii = 2 To WaveSize
                 If max_data < Abs_FFT(ii, 1) Then max_data = Abs_FFT(ii, 1)
                 If min_data > Abs_FFT(ii, 1) Then min_data = Abs_FFT(ii, 1)
             Next
@@ -111,7 +111,7 @@ Partial Public Class Form1
             Label4.Text = Format(scale_min, "0") & " [dB]"
 
             ' up span
-            Label8.Text = Format(s_rate_R / 2048 * (1023), "0") & " [Hz]"
+            Label8.Text = Format(s_rate_R / FFTWaveSize * (WaveSize - 1), "0") & " [Hz]"
             Label15.Text = Label8.Text
 
             ' draw frame   Range-check OK
@@ -133,7 +133,7 @@ Partial Public Class Form1
             myBrush.Color = myCol7
             ' The label starts 10 px right of the peak's x position and is clamped 175 px from the
             ' right edge so the text stays inside the box.
-            p_Lx = CInt(p2_Lx * max_val / (s_rate_R / 2048 * (1023))) + 10 : If p_Lx > (p2_Lx - 175) Then p_Lx = (p2_Lx - 175)
+            p_Lx = CInt(p2_Lx * max_val / (s_rate_R / FFTWaveSize * (WaveSize - 1))) + 10 : If p_Lx > (p2_Lx - 175) Then p_Lx = (p2_Lx - 175)
             p_Ly = 1
             myStr = Format(max_val, "0") & " [Hz]   TF = " & Format(20 * Math.Log10(Abs_FFT(max_index, 1)), "0") & " [dB]"
             g1.DrawString(myStr, Me.Font, myBrush, p_Lx, p_Ly)
@@ -146,14 +146,14 @@ Partial Public Class Form1
             ii = 1 : p = 0
             ' Bin 1024 lands on the right edge p2_Lx. The 1024 points fill Ps1(0..1023) exactly,
             ' so the loop bound and the array size must change together.
-            p_Lx = ii * p2_Lx / 1024
+            p_Lx = ii * p2_Lx / WaveSize
             ' Maps scale_min to the bottom pixel p2_Ly and scale_max to the top. Every value is at
             ' least 1e-11 here, so the dB value stays finite. Example: scale_min = -40, scale_max
             ' = 20, p2_Ly = 300 puts 0 dB at 300 - 300*40/60 = 100.
             p_Ly = p2_Ly - CLng(cof * (20 * Math.Log10(Abs_FFT(ii, 1)) - scale_min) / delta)
             Ps1(p).X = CInt(p_Lx) : Ps1(p).Y = CInt(p_Ly)
-            For ii = 2 To 1024
-                p_Lx = ii * p2_Lx / 1024
+            For ii = 2 To WaveSize
+                p_Lx = ii * p2_Lx / WaveSize
                 p_Ly = p2_Ly - CLng(cof * (20 * Math.Log10(Abs_FFT(ii, 1)) - scale_min) / delta)
                 p = p + 1 : Ps1(p).X = CInt(p_Lx) : Ps1(p).Y = CInt(p_Ly)
             Next
@@ -168,7 +168,7 @@ Partial Public Class Form1
 
             ' text-write  ※文字書き込み
             myBrush.Color = myCol7
-            p_Lx = CInt(p2_Lx * max_val / (s_rate_R / 2048 * (1023))) + 10 : If p_Lx > (p2_Lx - 175) Then p_Lx = (p2_Lx - 175)
+            p_Lx = CInt(p2_Lx * max_val / (s_rate_R / FFTWaveSize * (WaveSize - 1))) + 10 : If p_Lx > (p2_Lx - 175) Then p_Lx = (p2_Lx - 175)
             p_Ly = 1
             myStr = Format(max_val, "0") & " [Hz]" & "   ang(TF) = " & Format(Ang_FFT(max_index, 1), "0") & " [deg]"
             g2.DrawString(myStr, Me.Font, myBrush, p_Lx, p_Ly)
@@ -178,15 +178,15 @@ Partial Public Class Form1
             ' Half height is the 0 degree line, and the red line drawn at this y marks it.
             p = p3_Ly / 2                       ' half-size of p3_Ly
             ii = 1 : ki = 0
-            p_Lx = ii * p3_Lx / 1024
+            p_Lx = ii * p3_Lx / WaveSize
             ' CLng rounds the angle to whole degrees first. ±200 degrees would reach the edges, so
             ' ±180 stays 10 percent inside. Example: p3_Ly = 200 gives p = 100, and -180 degrees
             ' gives y = 190.
             p_Ly = p - p * CLng(Ang_FFT(ii, 1)) / 200
             Ps2(ki).X = CInt(p_Lx) : Ps2(ki).Y = CInt(p_Ly)
 
-            For ii = 2 To 1024
-                p_Lx = ii * p3_Lx / 1024
+            For ii = 2 To WaveSize
+                p_Lx = ii * p3_Lx / WaveSize
                 p_Ly = p - p * CLng(Ang_FFT(ii, 1)) / 200
                 ki = ki + 1 : Ps2(ki).X = CInt(p_Lx) : Ps2(ki).Y = CInt(p_Ly)
             Next
@@ -229,14 +229,14 @@ Partial Public Class Form1
         ' find max of TF
 
         ii = 1 : max_FFT_freq(1) = Freq_FFT(ii) : max_FFT(1) = Abs_FFT(ii, 1) : max_FFT_ang(1) = Ang_FFT(ii, 1)
-        For ii = 2 To 1024
+        For ii = 2 To WaveSize
             If Math.Abs(max_FFT(1)) < Math.Abs(Abs_FFT(ii, 1)) Then max_FFT(1) = Abs_FFT(ii, 1) : max_FFT_freq(1) = Freq_FFT(ii) : max_FFT_ang(1) = Ang_FFT(ii, 1)
         Next
 
 
         ' The frequency column is computed as (ii - 1) * s_rate_R / 2048 rather than read from
         ' Freq_FFT. Example: at 48000 Hz, row 3 is 46.875 Hz.
-        c2 = s_rate_R / 2048 : ii = 1 : c1 = 0
+        c2 = s_rate_R / FFTWaveSize : ii = 1 : c1 = 0
         Call pr(1, "Re-sampling rate [Hz]", s_rate_R, "i", "Frequency [Hz]", "|TF| [EU]", "Ang(TF) [deg]", "Re(TF) [EU]", "Im(TF) [EU]")
         ' The first eight rows also carry a label and a value in the leading columns; from row 9
         ' on those columns are empty.
@@ -258,7 +258,7 @@ Partial Public Class Form1
 
 
         ii = 9
-        Do While ii <= 1024
+        Do While ii <= WaveSize
             c1 = c1 + c2
             Call pr(0, "", "", ii, c1, Abs_FFT(ii, 1), Ang_FFT(ii, 1), Tra_Re(ii), Tra_Im(ii))
             ii = ii + 1
@@ -555,7 +555,7 @@ Partial Public Class Form1
         window_str = "Rectangular"
 
         ' window_func is indexed 1 to 2048, one weight per sample of the frame.
-        For j As Long = 1 To 2048
+        For j As Long = 1 To FFTWaveSize
             window_func(j) = 1
         Next
 
@@ -570,9 +570,9 @@ Partial Public Class Form1
         Window_menu.Text = "Window(Hanning)"
         window_str = "Hanning"
         Dim A_0 As Double = 2
-        Dim rr As Double = 2 * pi / 2048
+        Dim rr As Double = 2 * pi / FFTWaveSize
 
-        For j As Long = 1 To 2048
+        For j As Long = 1 To FFTWaveSize
             ' This is the periodic form over 2048 samples, so j = 1 gives 0. A_0 = 2 makes the
             ' window's mean 1, so amplitudes match the rectangular case.
             window_func(j) = A_0 * (0.5 - 0.5 * Math.Cos(rr * (j - 1)))
@@ -593,9 +593,9 @@ Partial Public Class Form1
         ' A_0 is about 1 / 0.5435, the window's mean, so the scaled window averages 1.
         Dim A_0 As Double = 2 * 0.91996320147194
         Dim a As Double = 0.5435
-        Dim rr As Double = 2 * pi / 2048
+        Dim rr As Double = 2 * pi / FFTWaveSize
 
-        For j As Long = 1 To 2048
+        For j As Long = 1 To FFTWaveSize
             window_func(j) = A_0 * (a - (1 - a) * Math.Cos(rr * (j - 1)))
         Next
 
@@ -611,13 +611,13 @@ Partial Public Class Form1
         window_str = "FlatTop"
         Dim A0 As Double = 2 * 2.014733690709015
 
-        Dim rr As Double = 2 * pi / 2048
+        Dim rr As Double = 2 * pi / FFTWaveSize
         Dim sinc As Double
 
-        For j As Long = 1 To 2048
+        For j As Long = 1 To FFTWaveSize
             ' The argument runs from 2*pi at j = 1, through zero at j = 1025, to just short of
             ' -2*pi at j = 2048.
-            sinc = 2 * pi * (1 - 2 * (j - 1) / 2048)
+            sinc = 2 * pi * (1 - 2 * (j - 1) / FFTWaveSize)
 
             ' At j = 1025 the argument is exactly zero, where sin(x)/x tends to 1.
             If Math.Abs(sinc) > zero Then

@@ -18,8 +18,8 @@ Partial Public Class Form1
         Dim myImage4 As Bitmap = New Bitmap(PictureBox4.Width, PictureBox4.Height)
         Dim g4 As Graphics = Graphics.FromImage(myImage4)
 
-        Dim junk_point(1023) As Point
-        Dim junk_point3(1023) As Point
+        Dim junk_point(WaveSize - 1) As Point
+        Dim junk_point3(WaveSize - 1) As Point
 
         Dim myPoint_i(20) As Point
 
@@ -70,7 +70,7 @@ Partial Public Class Form1
                 min_X = Abs_FFT(j, 1)
                 min_j = j
                 ' Bin 1 is skipped. The search covers bins 2 to 1024.
-                For j = 3 To 2048 / 2
+                For j = 3 To FFTWaveSize / 2
                     If max_X < Abs_FFT(j, 1) Then
                         max_X = Abs_FFT(j, 1)
                         max_j = j
@@ -105,7 +105,7 @@ Partial Public Class Form1
                 Label4.Text = Format(min_Y, "0.00") + " [EU]"
                 ' s_rate_R / 2048 is the bin spacing, and bin 1023 is the right edge. For example,
                 ' 48000 Hz gives 23.4375 Hz per bin and a label of 23977 Hz.
-                Label8.Text = Format(s_rate_R / 2048 * 1023, "0") + " [Hz]"
+                Label8.Text = Format(s_rate_R / FFTWaveSize * (WaveSize - 1), "0") + " [Hz]"
                 If SI_overall > -zero Then
                     Label14.Text = "SI +" + Format(Abs(SI_overall), "0.000") + " [EU]"
                 Else
@@ -124,7 +124,7 @@ Partial Public Class Form1
                 pressure = Format(max_freq, "0") + " [Hz]" + "   SI(OA) = " + Format(SI_overall, "0.000") + " [EU]"
                 ' The label follows the peak frequency. It is clamped 75 px from the right edge so
                 ' the text stays inside the box.
-                X2 = CInt(p2_Lx * max_freq / (s_rate_R / 2048 * 1023)) + 10
+                X2 = CInt(p2_Lx * max_freq / (s_rate_R / FFTWaveSize * (WaveSize - 1))) + 10
                 If X2 > p2_Lx - 75 Then
                     X2 = p2_Lx - 75
                 End If
@@ -139,14 +139,14 @@ Partial Public Class Form1
                 indicator_max = p2_Ly
                 zeroline = p2_Ly / 2
                 j = 1
-                X2 = j * p2_Lx / 1024
+                X2 = j * p2_Lx / WaveSize
                 ' min_Y maps to the bottom and max_Y to the top. For example, p2_Ly = 200 with a
                 ' range of −1..1 puts the value 0 at Y = 100.
                 Y2 = p2_Ly - CLng(indicator_max * (Abs_FFT(j, 1) - min_Y) / delta_y)
-                For j = 2 To 2048 / 2
+                For j = 2 To FFTWaveSize / 2
                     X1 = X2
                     Y1 = Y2
-                    X2 = j * p2_Lx / 1024
+                    X2 = j * p2_Lx / WaveSize
                     Y2 = p2_Ly - CLng(indicator_max * (Abs_FFT(j, 1) - min_Y) / delta_y)
                     ' Each segment is coloured by the sign of its end point.
                     If Abs_FFT(j, 1) > -zero Then
@@ -244,7 +244,7 @@ Partial Public Class Form1
         i = 8
         pr(0, "A weight ch2", A_weigh_str(2), i, Freq_FFT(i), Abs_FFT(i, 1), Ang_FFT(i, 1), SI_costh(i))
 
-        For i = 9 To 2048 / 2
+        For i = 9 To FFTWaveSize / 2
             pr(0, "", "", i, Freq_FFT(i), Abs_FFT(i, 1), Ang_FFT(i, 1), SI_costh(i))
         Next i
         pr(0, "Fileout")
@@ -257,7 +257,7 @@ Partial Public Class Form1
 
         ' Strictly more than 2048 samples must follow the trigger. For example, n_of_data_R = 3000
         ' with trigger_point = 952 leaves exactly 2048, so the plot is skipped.
-        If n_of_data_R - trigger_point > 2048 Then
+        If n_of_data_R - trigger_point > FFTWaveSize Then
             If averaging_status = 2 Then  '平均化開始ボタンを押して、タイマー１の次の実行
                 FFT2048(trigger_point, 1)
                 FFT2048(trigger_point, 2)
@@ -279,7 +279,7 @@ Partial Public Class Form1
                     FFT2048(trigger_point, 1)
                     FFT2048(trigger_point, 2)
                     cal_Tranfer_function()
-                    For j = 1 To 2048 / 2
+                    For j = 1 To FFTWaveSize / 2
                         ' The sums are only added to here, never reset. They must be zeroed before
                         ' averaging_status becomes 1.
                         Abs_FFT_ave(j, 1) = Abs_FFT_ave(j, 1) + Abs_FFT(j, 1)
@@ -287,7 +287,7 @@ Partial Public Class Form1
                         Tra_Im_sum(j) = Tra_Im_sum(j) + Tra_Im(j)
                     Next j
                     makeup = averaging_count
-                    For j = 1 To 2048 / 2
+                    For j = 1 To FFTWaveSize / 2
                         Abs_FFT(j, 1) = Abs_FFT_ave(j, 1) / makeup
                         Tra_Re(j) = Tra_Re_sum(j) / makeup
                         Tra_Im(j) = Tra_Im_sum(j) / makeup
@@ -310,13 +310,13 @@ Partial Public Class Form1
                     FFT2048(trigger_point, 1)
                     FFT2048(trigger_point, 2)
                     cal_Tranfer_function()
-                    For j = 1 To 2048 / 2
+                    For j = 1 To FFTWaveSize / 2
                         Abs_FFT_ave(j, 1) = Abs_FFT_ave(j, 1) + Abs_FFT(j, 1)
                         Tra_Re_sum(j) = Tra_Re_sum(j) + Tra_Re(j)
                         Tra_Im_sum(j) = Tra_Im_sum(j) + Tra_Im(j)
                     Next j
                     makeup = averaging_count
-                    For j = 1 To 2048 / 2
+                    For j = 1 To FFTWaveSize / 2
                         Abs_FFT(j, 1) = Abs_FFT_ave(j, 1) / makeup
                         Tra_Re(j) = Tra_Re_sum(j) / makeup
                         Tra_Im(j) = Tra_Im_sum(j) / makeup
@@ -345,7 +345,7 @@ Partial Public Class Form1
                 MsgBox("Unexpected averaging_status, averaging_status = " & CStr(averaging_status), vbCritical, "Error at Timer1_Sound_intensity")
                 ExitToolStripMenuItem_Click(ExitToolStripMenuItem, New System.EventArgs())
             End If
-        Else '  If n_of_data_R - trigger_point > 2048 Then
+        Else '  If n_of_data_R - trigger_point > FFTWaveSize Then
             If Log_sw = 1 Then
                 Display_Tranfer_function(2, averaging_status)
             ElseIf Log_sw = 2 Then
@@ -370,7 +370,7 @@ Partial Public Class Form1
         TF_overall = 0
         ' Requires FFT2048 to have run for both channels. Both columns of Re_FFT, Im_FFT and
         ' Abs_FFT are read.
-        For j = 1 To 2048 / 2
+        For j = 1 To FFTWaveSize / 2
             If Freq_FFT(j) > Freq_limit_TF Then
                 If Abs(Abs_FFT(j, 1)) > zero Then
                     ' This overwrites the channel-1 magnitude with the ratio ch2/ch1. Anything
@@ -425,8 +425,8 @@ Partial Public Class Form1
         Dim myImage4 As Bitmap = New Bitmap(PictureBox4.Width, PictureBox4.Height)
         Dim g4 As Graphics = Graphics.FromImage(myImage4)
 
-        Dim junk_point(1023) As Point
-        Dim junk_point3(1023) As Point
+        Dim junk_point(WaveSize - 1) As Point
+        Dim junk_point3(WaveSize - 1) As Point
 
         Dim myPoint_i(20) As Point
 
@@ -465,7 +465,7 @@ Partial Public Class Form1
             j = 1
             max_FFT(2) = Abs_FFT(j, 2)
             F = j
-            For j = 2 To 2048 / 2
+            For j = 2 To FFTWaveSize / 2
                 If Abs(max_FFT(2)) < Abs(Abs_FFT(j, 2)) Then
                     max_FFT(2) = Abs_FFT(j, 2)
                     F = j
@@ -476,7 +476,7 @@ Partial Public Class Form1
             max_FFT_1 = Abs_FFT(1, 1)
             min_FFT_1 = Abs_FFT(1, 1)
 
-            For j = 2 To 2048 / 2
+            For j = 2 To FFTWaveSize / 2
                 If max_FFT_1 < Abs_FFT(j, 1) Then max_FFT_1 = Abs_FFT(j, 1)
                 If min_FFT_1 > Abs_FFT(j, 1) Then min_FFT_1 = Abs_FFT(j, 1)
             Next j
@@ -493,7 +493,7 @@ Partial Public Class Form1
                 Call set_linear_scale_val(max_FFT_1, min_FFT_1, max_Y, min_Y)   ' calculate max_y and min_y
                 Label3.Text = Format(max_Y, "0.00E+00") + " [EU]"
                 Label4.Text = Format(min_Y, "0.00E+00") + " [EU]"
-                Label8.Text = Format(s_rate_R / 2048 * 1023, "0") + " [Hz]"
+                Label8.Text = Format(s_rate_R / FFTWaveSize * (WaveSize - 1), "0") + " [Hz]"
                 Label15.Text = Label8.Text
 
                 g2.Clear(myCol12)   ' 背景色を２で塗りなおし
@@ -507,7 +507,7 @@ Partial Public Class Form1
                 myBrush.Color = myCol7
                 ' The margin is 175 px here because this label is longer than the sound-intensity
                 ' one.
-                X1 = CInt(p2_Lx * max_FFT_freq_2 / (s_rate_R / 2048 * 1023)) + 10
+                X1 = CInt(p2_Lx * max_FFT_freq_2 / (s_rate_R / FFTWaveSize * (WaveSize - 1))) + 10
                 If X1 > p2_Lx - 175 Then
                     X1 = p2_Lx - 175
                 End If
@@ -520,15 +520,15 @@ Partial Public Class Form1
                 indicator_max = p2_Ly / (max_Y - min_Y)
                 myPen.Color = myCol7
                 LC = 0
-                X1 = p2_Lx * 1 / 1024
+                X1 = p2_Lx * 1 / WaveSize
                 ' The −1 puts min_Y on the last pixel row, p2_Ly − 1.
                 Y1 = p2_Ly - CLng(indicator_max * (Abs_FFT(1, 1) - min_Y)) - 1
                 junk_point(0).X = X1
                 junk_point(0).Y = Y1
 
 
-                For j = 2 To 2048 / 2
-                    X1 = p2_Lx * j / 1024
+                For j = 2 To FFTWaveSize / 2
+                    X1 = p2_Lx * j / WaveSize
                     Y1 = p2_Ly - CLng(indicator_max * (Abs_FFT(j, 1) - min_Y)) - 1
                     LC = LC + 1
                     junk_point(LC).X = X1
@@ -541,7 +541,7 @@ Partial Public Class Form1
 
                 g3.Clear(myCol12)   ' 背景色を２で塗りなおし
                 myBrush.Color = myCol7
-                X1 = CInt(p2_Lx * max_FFT_freq_2 / (s_rate_R / 2048 * 1023)) + 10
+                X1 = CInt(p2_Lx * max_FFT_freq_2 / (s_rate_R / FFTWaveSize * (WaveSize - 1))) + 10
                 If X1 > p2_Lx - 175 Then
                     X1 = p2_Lx - 175
                 End If
@@ -552,15 +552,15 @@ Partial Public Class Form1
                 myPen.Color = myCol7
                 zerolinef = p3_Ly / 2
                 LC = 0
-                X1 = p3_Lx * 1 / 1024
+                X1 = p3_Lx * 1 / WaveSize
                 ' ±200 deg spans the full half height. For example, p3_Ly = 200 and an angle of 90
                 ' give Y = 100 − 9000 / 200 = 55.
                 Y1 = zerolinef - (zerolinef * CLng(Ang_FFT(1, 1))) / 200
                 junk_point3(0).X = X1
                 junk_point3(0).Y = Y1
 
-                For j = 2 To 2048 / 2
-                    X1 = p3_Lx * j / 1024
+                For j = 2 To FFTWaveSize / 2
+                    X1 = p3_Lx * j / WaveSize
                     Y1 = zerolinef - (zerolinef * CLng(Ang_FFT(j, 1))) / 200
 
                     LC = LC + 1

@@ -22,7 +22,7 @@ Partial Public Class Form1
         Dim FFT_Grh, Time_scale_Grh, Indicator_Grh As Graphics
         Dim time_scale_ratio As Double
         Dim pz_center As Long 'Vertical center position of the wave data graph
-        Dim p1(1023), p2(1023), p3(20) As Point
+        Dim p1(WaveSize - 1), p2(WaveSize - 1), p3(20) As Point
         Dim max, min As Double
         Dim oa_string As String
         Dim alert_bcol As Color
@@ -66,7 +66,7 @@ Partial Public Class Form1
             max_FFT_freq(1) = Freq_FFT(1)
             max_FFT_freq(2) = Freq_FFT(1)
             min_abs_wfft = Abs_FFT(1, 1)
-            For i = 1 To 1024 Step 1
+            For i = 1 To WaveSize Step 1
                 If max_FFT(1) < Abs_FFT(i, 1) Then
                     max_FFT(1) = Abs_FFT(i, 1)
                     max_FFT_freq(1) = Freq_FFT(i)
@@ -112,7 +112,7 @@ Partial Public Class Form1
                 Label3.Text = Format(max, "0") & " [EU]"
                 ' Frequency of the last drawn bin. Example: s_rate_R = 44100 gives 44100 / 2048 *
                 ' 1023 ≈ 22028 Hz.
-                Label8.Text = Format(s_rate_R / 2048 * 1023, "0") & " [Hz]"
+                Label8.Text = Format(s_rate_R / FFTWaveSize * (WaveSize - 1), "0") & " [Hz]"
                 Label15.Text = Label8.Text
                 Label4.Text = Format(min, "0") & " [EU]"
 
@@ -125,7 +125,7 @@ Partial Public Class Form1
                 py = 1
                 ' Maps the peak frequency onto the graph width, with 1023 bins spanning p2_Lx. The
                 ' clamp keeps the roughly 160-pixel label inside the box.
-                px = CInt(p2_Lx * max_FFT_freq(j) / ((s_rate_R / 2048) * 1023)) + 2 '1023 = 2048*(1/2)-1
+                px = CInt(p2_Lx * max_FFT_freq(j) / ((s_rate_R / FFTWaveSize) * (WaveSize - 1))) + 2
                 If px > (p2_Lx - 160) Then px = p2_Lx - 160
                 v = New String() {Format(max_FFT_freq(j), "0"), " [Hz]   OA", CStr(j), " ", Format(Overall_FFT(j), "0"), " [EU]"}
                 oa_string = String.Concat(v)
@@ -136,7 +136,7 @@ Partial Public Class Form1
                 ' The channel-2 label sits 10 pixels below channel 1. The averaging text below
                 ' uses y = 21 so it clears both.
                 py = py + 10
-                px = CInt(p2_Lx * max_FFT_freq(j) / ((s_rate_R / 2048) * 1023)) + 2
+                px = CInt(p2_Lx * max_FFT_freq(j) / ((s_rate_R / FFTWaveSize) * (WaveSize - 1))) + 2
                 If px > (p2_Lx - 160) Then px = p2_Lx - 160
                 v = New String() {Format(max_FFT_freq(j), "0"), " [Hz]   OA", CStr(j), " ", Format(Overall_FFT(j), "0"), " [EU]"}
                 oa_string = String.Concat(v)
@@ -151,13 +151,13 @@ Partial Public Class Form1
                 ' Bin i goes to x = i * p2_Lx / 1024, so bin 1024 lands on the right edge. y is
                 ' flipped so larger amplitudes sit higher, and the -1 keeps zero amplitude on the
                 ' last pixel row.
-                px = CLng(i * p2_Lx / 1024)
+                px = CLng(i * p2_Lx / WaveSize)
                 py = p2_Ly - CLng(time_scale_ratio * (Abs_FFT(i, 1) - min)) - 1
                 p1(k).X = px
                 p1(k).Y = py
 
-                For i = 2 To 1024 Step 1
-                    px = CLng(i * p2_Lx / 1024)
+                For i = 2 To WaveSize Step 1
+                    px = CLng(i * p2_Lx / WaveSize)
                     py = p2_Ly - CLng(time_scale_ratio * (Abs_FFT(i, 1) - min)) - 1
                     k = k + 1
                     p1(k).X = px
@@ -170,13 +170,13 @@ Partial Public Class Form1
                 myPen.Color = myCol9
                 i = 1
                 k = 0
-                px = CLng(i * p2_Lx / 1024)
+                px = CLng(i * p2_Lx / WaveSize)
                 py = p2_Ly - CLng(time_scale_ratio * (Abs_FFT(i, 2) - min)) - 1
                 p1(k).X = px
                 p1(k).Y = py
 
-                For i = 2 To 1024 Step 1
-                    px = CLng(i * p2_Lx / 1024)
+                For i = 2 To WaveSize Step 1
+                    px = CLng(i * p2_Lx / WaveSize)
                     py = p2_Ly - CLng(time_scale_ratio * (Abs_FFT(i, 2) - min)) - 1
                     k = k + 1
                     p1(k).X = px
@@ -207,7 +207,7 @@ Partial Public Class Form1
                 pz_center = CLng(p3_Ly / 2)
                 i = 1
                 k = 0
-                px = CLng(i * p2_Lx / 1024)
+                px = CLng(i * p2_Lx / WaveSize)
                 ' CLng rounds the angle first, then Ang_FFT = ±200 maps to the top or bottom edge.
                 ' Example: p3_Ly = 200, Ang_FFT = 100 gives pz_center = 100 and py = 50. x uses
                 ' the spectrum width p2_Lx so the points line up with the FFT graph.
@@ -215,8 +215,8 @@ Partial Public Class Form1
                 p2(k).X = px
                 p2(k).Y = py
 
-                For i = 2 To 1024 Step 1
-                    px = CLng(i * p2_Lx / 1024)
+                For i = 2 To WaveSize Step 1
+                    px = CLng(i * p2_Lx / WaveSize)
                     py = CLng(pz_center - pz_center * CLng(Ang_FFT(i, 1)) / 200)
                     k = k + 1
                     p2(k).X = px
@@ -226,13 +226,13 @@ Partial Public Class Form1
                 myPen.Color = myCol9
                 i = 1
                 k = 0
-                px = CLng(i * p2_Lx / 1024)
+                px = CLng(i * p2_Lx / WaveSize)
                 py = CLng(pz_center - pz_center * CLng(Ang_FFT(i, 2)) / 200)
                 p2(k).X = px
                 p2(k).Y = py
 
-                For i = 2 To 1024 Step 1
-                    px = CLng(i * p2_Lx / 1024)
+                For i = 2 To WaveSize Step 1
+                    px = CLng(i * p2_Lx / WaveSize)
                     py = CLng(pz_center - pz_center * CLng(Ang_FFT(i, 2)) / 200)
                     k = k + 1
                     p2(k).X = px
@@ -329,7 +329,7 @@ Partial Public Class Form1
         ' The loop stops at n_of_data_R - 2048, so Tri_p is at most n_of_data_R - 2049 and a full
         ' 2048-sample window follows it. Example: n_of_data_R = 4096 gives a last i of 2048 and a
         ' largest Tri_p of 2047.
-        For i = 200 To n_of_data_R - 2048
+        For i = 200 To n_of_data_R - FFTWaveSize
             pre = now
             now = Math.Abs(wave_d_R(i, ch))
             ' Strict < before and >= after, so reaching the level exactly counts as a crossing,
@@ -455,7 +455,7 @@ Partial Public Class Form1
                         points_y(k0) = py
                         px_pre = px
                         py_pre = py
-                    ElseIf i < trigger_point + 2048 And phase = 1 Then
+                    ElseIf i < trigger_point + FFTWaveSize And phase = 1 Then
                         ReDim p(k0)
                         For k1 = 0 To k0 Step 1
                             p(k1).X = points_x(k1)
@@ -470,13 +470,13 @@ Partial Public Class Form1
                         k0 = k0 + 1
                         points_x(k0) = px
                         points_y(k0) = py
-                    ElseIf i < trigger_point + 2048 And phase = 2 Then
+                    ElseIf i < trigger_point + FFTWaveSize And phase = 2 Then
                         k0 = k0 + 1
                         points_x(k0) = px
                         points_y(k0) = py
                         px_pre = px
                         py_pre = py
-                    ElseIf i >= trigger_point + 2048 And phase = 2 Then
+                    ElseIf i >= trigger_point + FFTWaveSize And phase = 2 Then
                         ReDim p(k0)
                         For k1 = 0 To k0 Step 1
                             p(k1).X = points_x(k1)
@@ -491,7 +491,7 @@ Partial Public Class Form1
                         k0 = k0 + 1
                         points_x(k0) = px
                         points_y(k0) = py
-                    ElseIf i >= trigger_point + 2048 And phase = 3 Then
+                    ElseIf i >= trigger_point + FFTWaveSize And phase = 3 Then
                         k0 = k0 + 1
                         points_x(k0) = px
                         points_y(k0) = py
@@ -533,7 +533,7 @@ Partial Public Class Form1
                         points_y(k0) = py
                         px_pre = px
                         py_pre = py
-                    ElseIf i < trigger_point + 2048 And phase = 1 Then
+                    ElseIf i < trigger_point + FFTWaveSize And phase = 1 Then
                         ReDim p(k0)
                         For k1 = 0 To k0 Step 1
                             p(k1).X = points_x(k1)
@@ -548,13 +548,13 @@ Partial Public Class Form1
                         k0 = k0 + 1
                         points_x(k0) = px
                         points_y(k0) = py
-                    ElseIf i < trigger_point + 2048 And phase = 2 Then
+                    ElseIf i < trigger_point + FFTWaveSize And phase = 2 Then
                         k0 = k0 + 1
                         points_x(k0) = px
                         points_y(k0) = py
                         px_pre = px
                         py_pre = py
-                    ElseIf i >= trigger_point + 2048 And phase = 2 Then
+                    ElseIf i >= trigger_point + FFTWaveSize And phase = 2 Then
                         ReDim p(k0)
                         For k1 = 0 To k0 Step 1
                             p(k1).X = points_x(k1)
@@ -569,7 +569,7 @@ Partial Public Class Form1
                         k0 = k0 + 1
                         points_x(k0) = px
                         points_y(k0) = py
-                    ElseIf i >= trigger_point + 2048 And phase = 3 Then
+                    ElseIf i >= trigger_point + FFTWaveSize And phase = 3 Then
                         k0 = k0 + 1
                         points_x(k0) = px
                         points_y(k0) = py
@@ -623,7 +623,7 @@ Partial Public Class Form1
             ' only on the next start.
             averaging_n = CInt(Averaging_NumericUpDown2.Value)
             'Clear previous averaging result
-            For i = 1 To 1024 Step 1
+            For i = 1 To WaveSize Step 1
                 Abs_FFT_ave(i, 1) = 0.0#  'Initialization of averaging
                 Ang_FFT_ave(i, 1) = 0.0#
                 Abs_FFT_ave(i, 2) = 0.0#
@@ -669,8 +669,8 @@ Partial Public Class Form1
 
         ' Bin spacing of a 2048-point FFT. Bin i has frequency (i - 1) * s_ang, so 1024 bins reach
         ' just under half the rate. Example: 44100 / 2048 ≈ 21.53 Hz per bin.
-        s_ang = s_rate_R / 2048.0#  '2048/2  =1024
-        For i = 1 To 1024 Step 1
+        s_ang = s_rate_R / FFTWaveSize  '2048/2  =1024
+        For i = 1 To WaveSize Step 1
             Freq_FFT(i) = (i - 1) * s_ang
             ' Bin 1 is 0 Hz, where Log10 has no value, so its weight is fixed at 1.
             If (i = 1) Then

@@ -253,9 +253,9 @@ L1:
         Dim i As Long
         Dim j As Long
         Dim k1 As Long, k2 As Long
-        Dim Re_wave(2048) As Double   'FFT real
-        Dim Im_wave(2048) As Double   'FFT imag
-        Dim ND(2048) As Long   'dummy
+        Dim Re_wave(FFTWaveSize) As Double   'FFT real
+        Dim Im_wave(FFTWaveSize) As Double   'FFT imag
+        Dim ND(FFTWaveSize) As Long   'dummy
         Dim L As Long, L1 As Long, n As Long, N_log As Long, m As Long, ii As Long, jj As Long, LE As Long
         Dim ur As Double, st As Double, t As Double, tr As Double, ti As Double
         Dim W_f As Double, AN As Double
@@ -397,7 +397,7 @@ L1:
         Dim i As Long, time As Double
 
         ' This is the bin spacing in Hz, e.g. 44100/2048 is about 21.53 Hz.
-        FFT_time_step = s_rate_R / 2048
+        FFT_time_step = s_rate_R / FFTWaveSize
 
         ' The first six data rows also carry the settings in their first two columns, so the
         ' header and the spectrum share one table.
@@ -429,7 +429,7 @@ L1:
         pr(0, "A weight ch2", A_weigh_str(2), i, Freq_FFT(i), Re_FFT(i, 1), Im_FFT(i, 1), Abs_FFT(i, 1), Ang_FFT(i, 1), Re_FFT(i, 2), Im_FFT(i, 2), Abs_FFT(i, 2), Ang_FFT(i, 2))
 
         ' Rows 7 to 1024 complete the one-sided spectrum kept by FFT2048.
-        For i = 7 To 1024
+        For i = 7 To WaveSize
             time = time + FFT_time_step
             pr(0, "", "", i, Freq_FFT(i), Re_FFT(i, 1), Im_FFT(i, 1), Abs_FFT(i, 1), Ang_FFT(i, 1), Re_FFT(i, 2), Im_FFT(i, 2), Abs_FFT(i, 2), Ang_FFT(i, 2))
         Next

@@ -160,10 +160,10 @@ Partial Public Class Form1
     ''' Re_FFT and Im_FFT hold indices 0 to 2048, and window_func has the same bound. The magnitude,
     ''' angle and frequency arrays stop at 1024, half of 2048.
     ''' </summary>
-    Dim Re_FFT(2048, 2) As Double
-    Dim Im_FFT(2048, 2) As Double
-    Dim Abs_FFT(1024, 2) As Double
-    Dim Ang_FFT(1024, 2) As Double
+    Dim Re_FFT(FFTWaveSize, 2) As Double
+    Dim Im_FFT(FFTWaveSize, 2) As Double
+    Dim Abs_FFT(WaveSize, 2) As Double
+    Dim Ang_FFT(WaveSize, 2) As Double
     Dim max_FFT(2), max_FFT_freq(2) As Double
     ''' <summary>
     ''' max_FFT_ang is Object, not Double, so its elements start as Nothing and arithmetic on them
@@ -171,24 +171,24 @@ Partial Public Class Form1
     ''' trailing type.
     ''' </summary>
     Dim max_FFT_ang(2) As Object
-    Dim Freq_FFT(1024) As Double
+    Dim Freq_FFT(WaveSize) As Double
 
-    Dim Abs_FFT_ave(1024, 2) As Double
-    Dim Ang_FFT_ave(1024, 2) As Double
-    Dim Re_FFT_ave(1024, 2) As Double
-    Dim Im_FFT_ave(1024, 2) As Double
+    Dim Abs_FFT_ave(WaveSize, 2) As Double
+    Dim Ang_FFT_ave(WaveSize, 2) As Double
+    Dim Re_FFT_ave(WaveSize, 2) As Double
+    Dim Im_FFT_ave(WaveSize, 2) As Double
 
-    Dim Tra_Re(1024), Tra_Im(1024) As Double
-    Dim Tra_Re_sum(1024), Tra_Im_sum(1024) As Double
+    Dim Tra_Re(WaveSize), Tra_Im(WaveSize) As Double
+    Dim Tra_Re_sum(WaveSize), Tra_Im_sum(WaveSize) As Double
 
     'for sound intensity
-    Dim SI_costh(1024) As Double
-    Dim SI_costh_ave(1024) As Double
+    Dim SI_costh(WaveSize) As Double
+    Dim SI_costh_ave(WaveSize) As Double
     Dim Freq_limit_FFT As Double = 20.0
     Dim Freq_limit_SI As Double = 100.0
     Dim Freq_limit_TF As Double = 20.0
 
-    Dim A_weight(1024) As Double
+    Dim A_weight(WaveSize) As Double
     Dim A_weight_sw(2) As Integer
     Dim A_weigh_str(2) As String
 
@@ -219,7 +219,7 @@ Partial Public Class Form1
     Dim sound_c, temp, Diatance_mic As Double
     Dim window_sw As Integer
     Dim window_str As String
-    Dim window_func(2048) As Double
+    Dim window_func(FFTWaveSize) As Double
     Dim measurement_period As Double
 
     Dim p1_Lx, p1_Ly As Long

@@ -11,55 +11,55 @@ Partial Public Class Form1
         Dim s_rate As Double = 44100.0#
         Dim s_dt As Double
         Dim wave_size As Long
-        Dim file_size As Long
-        Dim bytes_per_wave As Long
-        Dim filesize As Long
+        Dim data_size As Long
+        Dim bytes_per_sec As Long
+        Dim riff_size As Long
 
         Dim t_f, s_a0, i_f, i_a0 As Double
         Dim s_d, i_d, t, s_env, i_env As Double
         Dim s_d_int, i_d_int As Integer
-        Dim Ls_loop As Long
+        Dim buffer_size As Long
 
 
         Dim s_wav As Integer
         Dim DefaultPathWaveFile As String
 
-        Dim fadeout_time, fadeout_time_sec, fadeout_level_ch1 As Double
+        Dim fadeout_time, fadeout_level, fadeout_end_time As Double
         Dim Knee_t As Double
 
         Dim i_From As Integer
-        Dim Raised_sign As Double
+        Dim fadeout_time_constant As Double
         Dim now_path As String
-        Dim sound_magnitude As Double
+        Dim sound_duration As Double
 
-        sound_magnitude = 1.0#
+        sound_duration = 1.0#
         s_dt = 1 / s_rate
         ' One second at 44100 Hz gives 44100 frames of 4 bytes (2 channels x 16 bit), so the data
         ' is 176400 bytes, the RIFF size is 176436 and the buffer is 176444 with the 44-byte
         ' header.
-        wave_size = CLng(s_rate * sound_magnitude)
-        file_size = wave_size * 4
-        filesize = file_size + 36
-        bytes_per_wave = CLng(s_rate) * 4
-        Ls_loop = file_size + 44
+        wave_size = CLng(s_rate * sound_duration)
+        data_size = wave_size * 4
+        riff_size = data_size + 36
+        bytes_per_sec = CLng(s_rate) * 4
+        buffer_size = data_size + 44
 
 
-        fadeout_time_sec = 0.2
-        fadeout_time = 0.15 * sound_magnitude
+        fadeout_level = 0.2
+        fadeout_time = 0.15 * sound_duration
 
         Knee_t = fadeout_time
-        fadeout_level_ch1 = sound_magnitude
+        fadeout_end_time = sound_duration
         ' Envelope time constant: -(1 - 0.15) / ln(0.2) ≈ 0.528 s, so the decay from 1 at Knee_t
         ' falls back to about 0.2 at t = 1 s, the end of the burst.
-        Raised_sign = -(fadeout_level_ch1 - Knee_t) / Math.Log(fadeout_time_sec)
-        ReDim muraWave(Ls_loop - 1)
+        fadeout_time_constant = -(fadeout_end_time - Knee_t) / Math.Log(fadeout_level)
+        ReDim muraWave(buffer_size - 1)
         i_From = 0
 
         muraWave(0) = &H52
         muraWave(i_From + 1) = &H49
         muraWave(i_From + 2) = &H46
         muraWave(i_From + 3) = &H46
-        Call change_byte(filesize, b1, b2, b3, b4)
+        Call change_byte(riff_size, b1, b2, b3, b4)
         i_From = 4
         muraWave(i_From) = b1
         muraWave(i_From + 1) = b2
@@ -91,7 +91,7 @@ Partial Public Class Form1
         muraWave(i_From + 1) = b2
         muraWave(i_From + 2) = b3
         muraWave(i_From + 3) = b4
-        Call change_byte(bytes_per_wave, b1, b2, b3, b4)
+        Call change_byte(bytes_per_sec, b1, b2, b3, b4)
         i_From = 28
         muraWave(i_From) = b1
         muraWave(i_From + 1) = b2
@@ -107,7 +107,7 @@ Partial Public Class Form1
         muraWave(i_From + 1) = &H61
         muraWave(i_From + 2) = &H74
         muraWave(i_From + 3) = &H61
-        Call change_byte(file_size, b1, b2, b3, b4)
+        Call change_byte(data_size, b1, b2, b3, b4)
         i_From = 40
         muraWave(i_From) = b1
         muraWave(i_From + 1) = b2
@@ -145,10 +145,10 @@ Partial Public Class Form1
             ' Before Knee_t both channels hold at 0.2 of full amplitude; at Knee_t the envelope
             ' steps to 1 and then decays.
             If t < Knee_t Then
-                s_env = fadeout_time_sec
-                i_env = fadeout_time_sec
+                s_env = fadeout_level
+                i_env = fadeout_level
             Else
-                s_env = Math.Exp(-1 * (t - Knee_t) / Raised_sign)
+                s_env = Math.Exp(-1 * (t - Knee_t) / fadeout_time_constant)
                 i_env = s_env
             End If
             s_d_int = CInt(s_env * s_a0 * Math.Sin(2 * pi * t_f * t + s_d))
@@ -171,7 +171,7 @@ Partial Public Class Form1
         objFile.Write(muraWave, 0, muraWave.Length)
         objFile.Close()
 
-        Call pr(1, "Wave data generated", "filesize", Ls_loop, "n_of_sampling", wave_size)
+        Call pr(1, "Wave data generated", "riff_size", buffer_size, "n_of_sampling", wave_size)
         Call pr(0, "Fileout")
 
     End Sub
@@ -410,13 +410,11 @@ error_process:
         mono_ste = 2
         s_rate = 44100.0#
         s_dt = 1 / s_rate
-        Dim wave_size As Long
-        Dim sFactor As Double
+        Dim decimation As Long
         ' The decimation factor is an integer, so s_rate_R only approximates the request, e.g.
         ' 8000 gives Int(5.5125) = 5 and s_rate_R = 8820 Hz.
-        wave_size = Int(s_rate / Request_sumpling_ratio)
-        sFactor = wave_size
-        s_rate_R = s_rate / sFactor
+        decimation = Int(s_rate / Request_sumpling_ratio)
+        s_rate_R = s_rate / decimation
         s_dt_R = 1 / s_rate_R
 
         Dim f_s, dt As Double

@@ -40,7 +40,7 @@ Partial Public Class Form1
         Dim min_data As Double
         Dim ki As Long
         Dim max_index As Long
-        Dim max_val As Double
+        Dim max_freq As Double
         Dim scale_max As Double
         Dim scale_min As Double
         Dim delta As Double
@@ -72,9 +72,9 @@ Partial Public Class Form1
                 If Math.Abs(max_FFT(2)) < Math.Abs(Abs_FFT(ii, 2)) Then max_FFT(2) = Abs_FFT(ii, 2) : max_index = ii
             Next
 
-            ' max_val holds the frequency of the peak bin, not a magnitude. The peak search uses
+            ' max_freq is the frequency of the peak bin. The peak search uses
             ' column 2 of Abs_FFT, and the labels then print column 1 and the phase at that index.
-            max_val = Freq_FFT(max_index)
+            max_freq = Freq_FFT(max_index)
 
 
             ' calculate maximum and minimum
@@ -133,9 +133,9 @@ Partial Public Class Form1
             myBrush.Color = myCol7
             ' The label starts 10 px right of the peak's x position and is clamped 175 px from the
             ' right edge so the text stays inside the box.
-            p_Lx = CInt(p2_Lx * max_val / (s_rate_R / FFTWaveSize * (WaveSize - 1))) + 10 : If p_Lx > (p2_Lx - 175) Then p_Lx = (p2_Lx - 175)
+            p_Lx = CInt(p2_Lx * max_freq / (s_rate_R / FFTWaveSize * (WaveSize - 1))) + 10 : If p_Lx > (p2_Lx - 175) Then p_Lx = (p2_Lx - 175)
             p_Ly = 1
-            myStr = Format(max_val, "0") & " [Hz]   TF = " & Format(20 * Math.Log10(Abs_FFT(max_index, 1)), "0") & " [dB]"
+            myStr = Format(max_freq, "0") & " [Hz]   TF = " & Format(20 * Math.Log10(Abs_FFT(max_index, 1)), "0") & " [dB]"
             g1.DrawString(myStr, Me.Font, myBrush, p_Lx, p_Ly)
 
             ' up draw lines
@@ -168,9 +168,9 @@ Partial Public Class Form1
 
             ' text-write  ※文字書き込み
             myBrush.Color = myCol7
-            p_Lx = CInt(p2_Lx * max_val / (s_rate_R / FFTWaveSize * (WaveSize - 1))) + 10 : If p_Lx > (p2_Lx - 175) Then p_Lx = (p2_Lx - 175)
+            p_Lx = CInt(p2_Lx * max_freq / (s_rate_R / FFTWaveSize * (WaveSize - 1))) + 10 : If p_Lx > (p2_Lx - 175) Then p_Lx = (p2_Lx - 175)
             p_Ly = 1
-            myStr = Format(max_val, "0") & " [Hz]" & "   ang(TF) = " & Format(Ang_FFT(max_index, 1), "0") & " [deg]"
+            myStr = Format(max_freq, "0") & " [Hz]" & "   ang(TF) = " & Format(Ang_FFT(max_index, 1), "0") & " [deg]"
             g2.DrawString(myStr, Me.Font, myBrush, p_Lx, p_Ly)
 
             ' draw lines

@@ -18,8 +18,8 @@ Partial Public Class Form1
         Dim myImage4 As Bitmap = New Bitmap(PictureBox4.Width, PictureBox4.Height)
         Dim g4 As Graphics = Graphics.FromImage(myImage4)
 
-        Dim junk_point(WaveSize - 1) As Point
-        Dim junk_point3(WaveSize - 1) As Point
+        Dim TF_points(WaveSize - 1) As Point
+        Dim TF_ang_points(WaveSize - 1) As Point
 
         Dim myPoint_i(20) As Point
 
@@ -35,8 +35,8 @@ Partial Public Class Form1
         Dim Y1 As Long
         Dim X2 As Long
         Dim Y2 As Long
-        Dim pressure As String
-        Dim indicator_max As Double
+        Dim label_str As String
+        Dim y_scale As Double
         Dim plus_or_minus As Integer
         Dim max_Y As Double
         Dim min_Y As Double
@@ -121,7 +121,7 @@ Partial Public Class Form1
                     g2.DrawString("Averaging finished.", Me.Font, myBrush, 1, 12)
                 End If
                 myBrush.Color = myCol7
-                pressure = Format(max_freq, "0") + " [Hz]" + "   SI(OA) = " + Format(SI_overall, "0.000") + " [EU]"
+                label_str = Format(max_freq, "0") + " [Hz]" + "   SI(OA) = " + Format(SI_overall, "0.000") + " [EU]"
                 ' The label follows the peak frequency. It is clamped 75 px from the right edge so
                 ' the text stays inside the box.
                 X2 = CInt(p2_Lx * max_freq / (s_rate_R / FFTWaveSize * (WaveSize - 1))) + 10
@@ -134,20 +134,20 @@ Partial Public Class Form1
                 Else
                     Y2 = 1
                 End If
-                g2.DrawString(pressure, Me.Font, myBrush, X2, Y2)
+                g2.DrawString(label_str, Me.Font, myBrush, X2, Y2)
 
-                indicator_max = p2_Ly
+                y_scale = p2_Ly
                 zeroline = p2_Ly / 2
                 j = 1
                 X2 = j * p2_Lx / WaveSize
                 ' min_Y maps to the bottom and max_Y to the top. For example, p2_Ly = 200 with a
                 ' range of −1..1 puts the value 0 at Y = 100.
-                Y2 = p2_Ly - CLng(indicator_max * (Abs_FFT(j, 1) - min_Y) / delta_y)
+                Y2 = p2_Ly - CLng(y_scale * (Abs_FFT(j, 1) - min_Y) / delta_y)
                 For j = 2 To FFTWaveSize / 2
                     X1 = X2
                     Y1 = Y2
                     X2 = j * p2_Lx / WaveSize
-                    Y2 = p2_Ly - CLng(indicator_max * (Abs_FFT(j, 1) - min_Y) / delta_y)
+                    Y2 = p2_Ly - CLng(y_scale * (Abs_FFT(j, 1) - min_Y) / delta_y)
                     ' Each segment is coloured by the sign of its end point.
                     If Abs_FFT(j, 1) > -zero Then
                         myPen.Color = myCol11
@@ -252,7 +252,7 @@ Partial Public Class Form1
 
     Sub Timer1_transfer_function(ByVal trigger_point As Long, ByRef averaging_finished As Integer)
         Dim j As Long
-        Dim makeup As Double
+        Dim ave_count As Double
         averaging_finished = 0
 
         ' Strictly more than 2048 samples must follow the trigger. For example, n_of_data_R = 3000
@@ -272,7 +272,7 @@ Partial Public Class Form1
                 End If
 
             ElseIf averaging_status = 1 Then '平均化中 
-                ' The count is raised before the comparison. If it starts at 0, makeup equals the
+                ' The count is raised before the comparison. If it starts at 0, ave_count equals the
                 ' number of frames summed so far, and the first pass divides by 1.
                 averaging_count = averaging_count + 1
                 If averaging_count < averaging_n Then
@@ -286,11 +286,11 @@ Partial Public Class Form1
                         Tra_Re_sum(j) = Tra_Re_sum(j) + Tra_Re(j)
                         Tra_Im_sum(j) = Tra_Im_sum(j) + Tra_Im(j)
                     Next j
-                    makeup = averaging_count
+                    ave_count = averaging_count
                     For j = 1 To FFTWaveSize / 2
-                        Abs_FFT(j, 1) = Abs_FFT_ave(j, 1) / makeup
-                        Tra_Re(j) = Tra_Re_sum(j) / makeup
-                        Tra_Im(j) = Tra_Im_sum(j) / makeup
+                        Abs_FFT(j, 1) = Abs_FFT_ave(j, 1) / ave_count
+                        Tra_Re(j) = Tra_Re_sum(j) / ave_count
+                        Tra_Im(j) = Tra_Im_sum(j) / ave_count
                         ' The phase comes from the averaged Re and Im, not from averaged angles.
                         ' This way wrap-around near ±180 deg cannot cancel out.
                         Ang_FFT(j, 1) = ang_comp(Tra_Re(j), Tra_Im(j))
@@ -315,15 +315,15 @@ Partial Public Class Form1
                         Tra_Re_sum(j) = Tra_Re_sum(j) + Tra_Re(j)
                         Tra_Im_sum(j) = Tra_Im_sum(j) + Tra_Im(j)
                     Next j
-                    makeup = averaging_count
+                    ave_count = averaging_count
                     For j = 1 To FFTWaveSize / 2
-                        Abs_FFT(j, 1) = Abs_FFT_ave(j, 1) / makeup
-                        Tra_Re(j) = Tra_Re_sum(j) / makeup
-                        Tra_Im(j) = Tra_Im_sum(j) / makeup
+                        Abs_FFT(j, 1) = Abs_FFT_ave(j, 1) / ave_count
+                        Tra_Re(j) = Tra_Re_sum(j) / ave_count
+                        Tra_Im(j) = Tra_Im_sum(j) / ave_count
                         Ang_FFT(j, 1) = ang_comp(Tra_Re(j), Tra_Im(j))
                     Next j
                     TF_overall_sum = TF_overall_sum + TF_overall
-                    TF_overall = TF_overall_sum / makeup
+                    TF_overall = TF_overall_sum / ave_count
                     ' The status must be 3 during the display call so the plot is labelled
                     ' "Averaging finished.". It is then set to 2 before Averaging_Click runs.
                     averaging_status = 3
@@ -360,7 +360,7 @@ Partial Public Class Form1
 
     Sub cal_Tranfer_function()
         Dim j As Long
-        Dim peak As Double
+        Dim power_ch1 As Double
 
         ' 伝達関数を計算
         j = 1
@@ -384,12 +384,12 @@ Partial Public Class Form1
                 Tra_Re(j) = Re_FFT(j, 1) * Re_FFT(j, 2) + Im_FFT(j, 1) * Im_FFT(j, 2)
                 Tra_Im(j) = Re_FFT(j, 1) * Im_FFT(j, 2) - Re_FFT(j, 2) * Im_FFT(j, 1)
                 ' The phase is taken from the cross spectrum before the division. Dividing by the
-                ' real, positive peak does not change the angle.
+                ' real, positive power_ch1 (|ch1|²) does not change the angle.
                 Ang_FFT(j, 1) = ang_comp(Tra_Re(j), Tra_Im(j))
-                peak = Re_FFT(j, 1) ^ 2 + Im_FFT(j, 1) ^ 2
-                If peak > zero Then
-                    Tra_Re(j) = Tra_Re(j) / peak
-                    Tra_Im(j) = Tra_Im(j) / peak
+                power_ch1 = Re_FFT(j, 1) ^ 2 + Im_FFT(j, 1) ^ 2
+                If power_ch1 > zero Then
+                    Tra_Re(j) = Tra_Re(j) / power_ch1
+                    Tra_Im(j) = Tra_Im(j) / power_ch1
                 Else
                     Tra_Re(j) = 1
                     Tra_Im(j) = 1
@@ -425,8 +425,8 @@ Partial Public Class Form1
         Dim myImage4 As Bitmap = New Bitmap(PictureBox4.Width, PictureBox4.Height)
         Dim g4 As Graphics = Graphics.FromImage(myImage4)
 
-        Dim junk_point(WaveSize - 1) As Point
-        Dim junk_point3(WaveSize - 1) As Point
+        Dim TF_points(WaveSize - 1) As Point
+        Dim TF_ang_points(WaveSize - 1) As Point
 
         Dim myPoint_i(20) As Point
 
@@ -437,8 +437,8 @@ Partial Public Class Form1
         Dim j, F As Long
         Dim X1 As Long
         Dim Y1 As Long
-        Dim pressure As String
-        Dim indicator_max As Double
+        Dim label_str As String
+        Dim y_scale As Double
         Dim max_Y As Double
         Dim min_Y As Double
         Dim zerolinef As Long
@@ -487,8 +487,8 @@ Partial Public Class Form1
                 g2.Clear(myCol12)
                 g3.Clear(myCol12)
                 myBrush.Color = myCol2
-                pressure = "Max value =0, Transfer function skipped."
-                pr(0, pressure)
+                label_str = "Max value =0, Transfer function skipped."
+                pr(0, label_str)
             Else
                 Call set_linear_scale_val(max_FFT_1, min_FFT_1, max_Y, min_Y)   ' calculate max_y and min_y
                 Label3.Text = Format(max_Y, "0.00E+00") + " [EU]"
@@ -512,30 +512,29 @@ Partial Public Class Form1
                     X1 = p2_Lx - 175
                 End If
                 Y1 = 1
-                pressure = Format(max_FFT_freq_2, "0") + " [Hz]" + "   TF = " + Format(Abs_FFT(F, 1), "0.000E+00") + " [EU]"
-                g2.DrawString(pressure, Me.Font, myBrush, X1, Y1)
+                label_str = Format(max_FFT_freq_2, "0") + " [Hz]" + "   TF = " + Format(Abs_FFT(F, 1), "0.000E+00") + " [EU]"
+                g2.DrawString(label_str, Me.Font, myBrush, X1, Y1)
 
-                ' indicator_max is pixels per unit here, unlike the sound-intensity display where
-                ' it is the full height.
-                indicator_max = p2_Ly / (max_Y - min_Y)
+                ' y_scale is pixels per unit here.
+                y_scale = p2_Ly / (max_Y - min_Y)
                 myPen.Color = myCol7
                 LC = 0
                 X1 = p2_Lx * 1 / WaveSize
                 ' The −1 puts min_Y on the last pixel row, p2_Ly − 1.
-                Y1 = p2_Ly - CLng(indicator_max * (Abs_FFT(1, 1) - min_Y)) - 1
-                junk_point(0).X = X1
-                junk_point(0).Y = Y1
+                Y1 = p2_Ly - CLng(y_scale * (Abs_FFT(1, 1) - min_Y)) - 1
+                TF_points(0).X = X1
+                TF_points(0).Y = Y1
 
 
                 For j = 2 To FFTWaveSize / 2
                     X1 = p2_Lx * j / WaveSize
-                    Y1 = p2_Ly - CLng(indicator_max * (Abs_FFT(j, 1) - min_Y)) - 1
+                    Y1 = p2_Ly - CLng(y_scale * (Abs_FFT(j, 1) - min_Y)) - 1
                     LC = LC + 1
-                    junk_point(LC).X = X1
-                    junk_point(LC).Y = Y1
+                    TF_points(LC).X = X1
+                    TF_points(LC).Y = Y1
                 Next j
-                ' junk_point holds exactly 1024 points, indices 0 to 1023, one per bin 1 to 1024.
-                g2.DrawLines(myPen, junk_point)
+                ' TF_points holds exactly 1024 points, indices 0 to 1023, one per bin 1 to 1024.
+                g2.DrawLines(myPen, TF_points)
                 If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
                 PictureBox2.Image = myImage2
 
@@ -546,8 +545,8 @@ Partial Public Class Form1
                     X1 = p2_Lx - 175
                 End If
                 Y1 = 1
-                pressure = Format(max_FFT_freq_2, "0") + " [Hz]" + "   ang(TF) = " + Format(Ang_FFT(F, 1), "0") + " [deg]"
-                g3.DrawString(pressure, Me.Font, myBrush, X1, Y1)
+                label_str = Format(max_FFT_freq_2, "0") + " [Hz]" + "   ang(TF) = " + Format(Ang_FFT(F, 1), "0") + " [deg]"
+                g3.DrawString(label_str, Me.Font, myBrush, X1, Y1)
 
                 myPen.Color = myCol7
                 zerolinef = p3_Ly / 2
@@ -556,18 +555,18 @@ Partial Public Class Form1
                 ' ±200 deg spans the full half height. For example, p3_Ly = 200 and an angle of 90
                 ' give Y = 100 − 9000 / 200 = 55.
                 Y1 = zerolinef - (zerolinef * CLng(Ang_FFT(1, 1))) / 200
-                junk_point3(0).X = X1
-                junk_point3(0).Y = Y1
+                TF_ang_points(0).X = X1
+                TF_ang_points(0).Y = Y1
 
                 For j = 2 To FFTWaveSize / 2
                     X1 = p3_Lx * j / WaveSize
                     Y1 = zerolinef - (zerolinef * CLng(Ang_FFT(j, 1))) / 200
 
                     LC = LC + 1
-                    junk_point3(LC).X = X1
-                    junk_point3(LC).Y = Y1
+                    TF_ang_points(LC).X = X1
+                    TF_ang_points(LC).Y = Y1
                 Next j
-                g3.DrawLines(myPen, junk_point3)
+                g3.DrawLines(myPen, TF_ang_points)
                 myPen.Color = myCol15
                 g3.DrawLine(myPen, 0, zerolinef, p3_Lx, zerolinef)
                 If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()

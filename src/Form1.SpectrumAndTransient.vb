@@ -13,14 +13,14 @@ Partial Public Class Form1
         'ave_staus : 1 -> Averaging,  2 -> Averaging on going, 3 -> Averaging finished
         'isw : 1->Display FFT,  2->Do not display FFT
         '------------------------------------------------------------------
-        Dim FFT_Bmp, Time_scale_Bmp, Indicator_Bmp As Bitmap
+        Dim FFT_Bmp, Phase_Bmp, Indicator_Bmp As Bitmap
         Dim i As Long
         Dim j As Integer
         Dim px As Long
         Dim py, k As Long
         Dim max_abs_wfft, min_abs_wfft As Double
-        Dim FFT_Grh, Time_scale_Grh, Indicator_Grh As Graphics
-        Dim time_scale_ratio As Double
+        Dim FFT_Grh, Phase_Grh, Indicator_Grh As Graphics
+        Dim amp_scale_ratio As Double
         Dim pz_center As Long 'Vertical center position of the wave data graph
         Dim p1(WaveSize - 1), p2(WaveSize - 1), p3(20) As Point
         Dim max, min As Double
@@ -35,11 +35,11 @@ Partial Public Class Form1
         End If
 
         FFT_Bmp = New Bitmap(PictureBox2.Width, PictureBox2.Height)
-        Time_scale_Bmp = New Bitmap(PictureBox3.Width, PictureBox3.Height)
+        Phase_Bmp = New Bitmap(PictureBox3.Width, PictureBox3.Height)
         Indicator_Bmp = New Bitmap(PictureBox4.Width, PictureBox4.Height)
 
         FFT_Grh = Graphics.FromImage(FFT_Bmp)
-        Time_scale_Grh = Graphics.FromImage(Time_scale_Bmp)
+        Phase_Grh = Graphics.FromImage(Phase_Bmp)
         Indicator_Grh = Graphics.FromImage(Indicator_Bmp)
 
         '------------------------------------------------------------------
@@ -49,14 +49,14 @@ Partial Public Class Form1
             ' With isw = 2 only the FFT and phase boxes are replaced. The indicator bar keeps its
             ' previous image.
             Call FFT_Grh.Clear(myCol12)
-            Call Time_scale_Grh.Clear(myCol12)
+            Call Phase_Grh.Clear(myCol12)
             myBrush.Color = myCol2
             Call FFT_Grh.DrawString("FFT skipped.", Font, myBrush, 1, 10)
-            Call Time_scale_Grh.DrawString("FFT skipped.", Font, myBrush, 1, 10)
+            Call Phase_Grh.DrawString("FFT skipped.", Font, myBrush, 1, 10)
             If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
             PictureBox2.Image = FFT_Bmp
             If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()
-            PictureBox3.Image = Time_scale_Bmp
+            PictureBox3.Image = Phase_Bmp
         Else
             '------------------------------------------------------------------
             'Get max FFT amplitude of all channel
@@ -91,24 +91,24 @@ Partial Public Class Form1
                 max_abs_wfft = max_FFT(2)
             End If
 
-            ' Below 1 nothing is scaled, so time_scale_ratio is never computed from a tiny span.
+            ' Below 1 nothing is scaled, so amp_scale_ratio is never computed from a tiny span.
             ' PictureBox4 keeps its previous bar.
             If max_abs_wfft < 1 Then
                 Call FFT_Grh.Clear(myCol12)
-                Call Time_scale_Grh.Clear(myCol12)
+                Call Phase_Grh.Clear(myCol12)
                 myBrush.Color = myCol2
                 Call FFT_Grh.DrawString("Max value < 1, FFT skipped.", Font, myBrush, 1, 10)
-                Call Time_scale_Grh.DrawString("Max value < 1, FFT skipped.", Font, myBrush, 1, 10)
+                Call Phase_Grh.DrawString("Max value < 1, FFT skipped.", Font, myBrush, 1, 10)
                 If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
                 PictureBox2.Image = FFT_Bmp
                 If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()
-                PictureBox3.Image = Time_scale_Bmp
+                PictureBox3.Image = Phase_Bmp
             Else
                 Call set_linear_scale_val(max_abs_wfft, min_abs_wfft, max, min)
                 ' The spectrum baseline is forced to zero amplitude whatever the smallest bin was.
                 min = 0
 
-                time_scale_ratio = p2_Ly / (max - min)
+                amp_scale_ratio = p2_Ly / (max - min)
                 Label3.Text = Format(max, "0") & " [EU]"
                 ' Frequency of the last drawn bin. Example: s_rate_R = 44100 gives 44100 / 2048 *
                 ' 1023 ≈ 22028 Hz.
@@ -152,13 +152,13 @@ Partial Public Class Form1
                 ' flipped so larger amplitudes sit higher, and the -1 keeps zero amplitude on the
                 ' last pixel row.
                 px = CLng(i * p2_Lx / WaveSize)
-                py = p2_Ly - CLng(time_scale_ratio * (Abs_FFT(i, 1) - min)) - 1
+                py = p2_Ly - CLng(amp_scale_ratio * (Abs_FFT(i, 1) - min)) - 1
                 p1(k).X = px
                 p1(k).Y = py
 
                 For i = 2 To WaveSize Step 1
                     px = CLng(i * p2_Lx / WaveSize)
-                    py = p2_Ly - CLng(time_scale_ratio * (Abs_FFT(i, 1) - min)) - 1
+                    py = p2_Ly - CLng(amp_scale_ratio * (Abs_FFT(i, 1) - min)) - 1
                     k = k + 1
                     p1(k).X = px
                     p1(k).Y = py
@@ -171,13 +171,13 @@ Partial Public Class Form1
                 i = 1
                 k = 0
                 px = CLng(i * p2_Lx / WaveSize)
-                py = p2_Ly - CLng(time_scale_ratio * (Abs_FFT(i, 2) - min)) - 1
+                py = p2_Ly - CLng(amp_scale_ratio * (Abs_FFT(i, 2) - min)) - 1
                 p1(k).X = px
                 p1(k).Y = py
 
                 For i = 2 To WaveSize Step 1
                     px = CLng(i * p2_Lx / WaveSize)
-                    py = p2_Ly - CLng(time_scale_ratio * (Abs_FFT(i, 2) - min)) - 1
+                    py = p2_Ly - CLng(amp_scale_ratio * (Abs_FFT(i, 2) - min)) - 1
                     k = k + 1
                     p1(k).X = px
                     p1(k).Y = py
@@ -187,17 +187,17 @@ Partial Public Class Form1
                 '------------------------------------------------------
                 '   Phase graph   (Display_freq)
                 '------------------------------------------------------
-                Call Time_scale_Grh.Clear(myCol12)
+                Call Phase_Grh.Clear(myCol12)
                 ' Drawn before PictureBox2.Image is assigned, so the text is part of the shown
                 ' bitmap.
                 If ave_staus = 1 Then  'Method enter 1 when Averaging switch is ON.
                     myBrush.Color = myCol2
                     Call FFT_Grh.DrawString("Averaging " & averaging_count, Font, myBrush, 1, 21)
-                    Call Time_scale_Grh.DrawString("Averaging " & averaging_count, Font, myBrush, 1, 1)
+                    Call Phase_Grh.DrawString("Averaging " & averaging_count, Font, myBrush, 1, 1)
                 ElseIf ave_staus = 3 Then 'Method enter 3 when Averaging switch is ON. Data is averaged and get fineshed.
                     myBrush.Color = myCol2
                     Call FFT_Grh.DrawString("Averaging finished.", Font, myBrush, 1, 21)
-                    Call Time_scale_Grh.DrawString("Averaging finished", Font, myBrush, 1, 1)
+                    Call Phase_Grh.DrawString("Averaging finished", Font, myBrush, 1, 1)
                 End If
 
                 If PictureBox2.Image IsNot Nothing Then PictureBox2.Image.Dispose()
@@ -222,7 +222,7 @@ Partial Public Class Form1
                     p2(k).X = px
                     p2(k).Y = py
                 Next i
-                Call Time_scale_Grh.DrawLines(myPen, p2)
+                Call Phase_Grh.DrawLines(myPen, p2)
                 myPen.Color = myCol9
                 i = 1
                 k = 0
@@ -238,9 +238,9 @@ Partial Public Class Form1
                     p2(k).X = px
                     p2(k).Y = py
                 Next i
-                Call Time_scale_Grh.DrawLines(myPen, p2)
+                Call Phase_Grh.DrawLines(myPen, p2)
                 If PictureBox3.Image IsNot Nothing Then PictureBox3.Image.Dispose()
-                PictureBox3.Image = Time_scale_Bmp
+                PictureBox3.Image = Phase_Bmp
 
                 '------------------------------------------------------
                 '   Lines of status indicator   (Display_freq)
@@ -270,7 +270,7 @@ Partial Public Class Form1
             End If    'max_abs_wfft < 1
         End If
         FFT_Grh.Dispose()
-        Time_scale_Grh.Dispose()
+        Phase_Grh.Dispose()
         Indicator_Grh.Dispose()
     End Sub
 
@@ -653,7 +653,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Set_44100_Hz_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Set_44100_Hz.Click
-        Dim s_ang, a_w As Double
+        Dim d_freq_R, a_w As Double
         Dim i As Long
         Dim r1 As Long
         Dim f As Double
@@ -667,11 +667,11 @@ Partial Public Class Form1
         s_rate_R = s_rate / f
         s_dt_R = 1.0# / s_rate_R
 
-        ' Bin spacing of a 2048-point FFT. Bin i has frequency (i - 1) * s_ang, so 1024 bins reach
+        ' Bin spacing of a 2048-point FFT. Bin i has frequency (i - 1) * d_freq_R, so 1024 bins reach
         ' just under half the rate. Example: 44100 / 2048 ≈ 21.53 Hz per bin.
-        s_ang = s_rate_R / FFTWaveSize  '2048/2  =1024
+        d_freq_R = s_rate_R / FFTWaveSize  '2048/2  =1024
         For i = 1 To WaveSize Step 1
-            Freq_FFT(i) = (i - 1) * s_ang
+            Freq_FFT(i) = (i - 1) * d_freq_R
             ' Bin 1 is 0 Hz, where Log10 has no value, so its weight is fixed at 1.
             If (i = 1) Then
                 a_w = 0.0#

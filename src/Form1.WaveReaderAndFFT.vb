@@ -263,7 +263,7 @@ L1:
 
         Dim msg As String   'For error message
 
-        Dim A_weigh_wick As Double, A_weigh_wuck As Double
+        Dim A_weigh_Re As Double, A_weigh_Im As Double
 
 
         'check
@@ -359,14 +359,14 @@ L1:
             If Freq_FFT(j + 1) > Freq_limit_FFT Then
                 If A_weight_sw(ich) = 1 Then
                     Re_FFT(j + 1, ich) = Re_wave(j)
-                    A_weigh_wick = Re_wave(j)
+                    A_weigh_Re = Re_wave(j)
                     Im_FFT(j + 1, ich) = Im_wave(j)
-                    A_weigh_wuck = Im_wave(j)
+                    A_weigh_Im = Im_wave(j)
                 ElseIf A_weight_sw(ich) = 2 Then
                     Re_FFT(j + 1, ich) = Re_wave(j) * A_weight(j + 1)
-                    A_weigh_wick = Re_FFT(j + 1, ich)
+                    A_weigh_Re = Re_FFT(j + 1, ich)
                     Im_FFT(j + 1, ich) = Im_wave(j) * A_weight(j + 1)
-                    A_weigh_wuck = Im_FFT(j + 1, ich)
+                    A_weigh_Im = Im_FFT(j + 1, ich)
                 Else
                     msg = "Unexpected A_weight_sw(ich)" + vbNewLine + vbNewLine
                     msg = msg + "ich = " + CStr(ich) + vbNewLine
@@ -374,8 +374,8 @@ L1:
                     MsgBox(msg, MsgBoxStyle.Critical, "Error at FFT2048")
                     ExitToolStripMenuItem_Click(ExitToolStripMenuItem, New System.EventArgs)
                 End If
-                Abs_FFT(j + 1, ich) = 2 * Math.Sqrt(A_weigh_wick * A_weigh_wick + A_weigh_wuck * A_weigh_wuck)
-                Ang_FFT(j + 1, ich) = ang_comp(A_weigh_wick, A_weigh_wuck)
+                Abs_FFT(j + 1, ich) = 2 * Math.Sqrt(A_weigh_Re * A_weigh_Re + A_weigh_Im * A_weigh_Im)
+                Ang_FFT(j + 1, ich) = ang_comp(A_weigh_Re, A_weigh_Im)
                 ' The overall is a plain linear sum of the bin amplitudes, not a sum of energies.
                 Overall_FFT(ich) = Overall_FFT(ich) + Abs_FFT(j + 1, ich)
 

@@ -18,9 +18,8 @@ Partial Public Class Form1
         s_rate_R = s_rate / jc
         s_dt_R = 1.0 / s_rate_R
 
-        Dim dt_R As Double = s_dt_R
-        Dim f1, ph1, t1, f2, ph2, t2, x1t1, x2t1, x1t2, x2t2 As Double
-        Dim theta_deg, theta_rad, tau1_1, tau1_2, tau2_1, tau2_2 As Double
+        Dim f1, ph1, t1, f2, ph2, t2, x1t1, x2t1, x2t2 As Double
+        Dim theta_deg, theta_rad, tau1_1, tau1_2 As Double
         theta_deg = 30.0
         theta_rad = theta_deg * pi / 180.0
         ' tau = d·cos(theta)/c. With d = 0.05 m and c = 343.7 m/s, this gives about +1.26e-4 s for
@@ -46,7 +45,7 @@ Partial Public Class Form1
         ' should report both angles.
         For j = 1 To 2348
             ' Time zero falls at sample 200, so the phases ph1 and ph2 refer to that sample.
-            x1t1 = (j - 200) * dt_R    't of 1st microphone
+            x1t1 = (j - 200) * s_dt_R    't of 1st microphone
             wave_d_R(j, 1) = 3000 * Math.Cos(t1 * x1t1 + ph1) + 2000 * Math.Cos(t2 * x1t1 + ph2)
             x2t1 = x1t1 + tau1_1
             x2t2 = x1t1 + tau1_2
@@ -180,7 +179,7 @@ Partial Public Class Form1
                     Overall_FFT_sum(1) += Overall_FFT(1)   '2012/08/20
                     Overall_FFT_sum(2) += Overall_FFT(2)   '2012/08/20
 
-                    a = CDbl(averaging_count)
+                    a = averaging_count
                     For jj = 1 To WaveSize
                         Abs_FFT(jj, 1) = Abs_FFT_ave(jj, 1) / a
                         Abs_FFT(jj, 2) = Abs_FFT_ave(jj, 2) / a
@@ -222,7 +221,7 @@ Partial Public Class Form1
                     Overall_FFT_sum(1) += Overall_FFT(1)   '2012/08/20
                     Overall_FFT_sum(2) += Overall_FFT(2)   '2012/08/20
 
-                    a = CDbl(averaging_count)
+                    a = averaging_count
                     For jjjj = 1 To WaveSize
                         Abs_FFT(jjjj, 1) = Abs_FFT_ave(jjjj, 1) / a
                         Abs_FFT(jjjj, 2) = Abs_FFT_ave(jjjj, 2) / a
@@ -297,8 +296,8 @@ Partial Public Class Form1
                 ElseIf Log_sw = 2 Then             '2012/5/1
                     ' A log scale is not allowed in sound intensity mode. Log_sw is forced to 1
                     ' and the frame is still displayed.
-                    pr(1, "Log scale is inhibit in sound intensity mode.", "Log_sw is changed to 1.", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)   '2012/5/1
-                    pr(0, "Fileout", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)                   '2012/5/1
+                    pr(1, "Log scale is inhibit in sound intensity mode.", "Log_sw is changed to 1.")   '2012/5/1
+                    pr(0, "Fileout")                   '2012/5/1
                     Log_sw = 1                          '2012/5/1
                     Display_Sound_intensity(1, averaging_status)     '2012/5/1
                 Else
@@ -328,7 +327,7 @@ Partial Public Class Form1
                     Next j
 
                     '2012/07/23
-                    a = CDbl(averaging_count)
+                    a = averaging_count
                     SI_overall_sum += SI_overall    '2012/08/20
                     ' theta and cos_theta are averaged separately, so theta is not Arc_cosine of
                     ' the averaged cos_theta.
@@ -349,8 +348,8 @@ Partial Public Class Form1
                     If Log_sw = 1 Then
                         Display_Sound_intensity(1, averaging_status)      '2012/5/1
                     ElseIf Log_sw = 2 Then             '2012/5/1
-                        pr(1, "Log scale is inhibit in sound intensity mode.", "Log_sw is changed to 1.", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)   '2012/5/1
-                        pr(0, "Fileout", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)                   '2012/5/1
+                        pr(1, "Log scale is inhibit in sound intensity mode.", "Log_sw is changed to 1.")   '2012/5/1
+                        pr(0, "Fileout")                   '2012/5/1
                         Log_sw = 1                          '2012/5/1
                         Display_Sound_intensity(1, averaging_status)     '2012/5/1
                     Else
@@ -375,7 +374,7 @@ Partial Public Class Form1
                     Next j
 
                     '2012/07/23
-                    a = CDbl(averaging_count)
+                    a = averaging_count
                     SI_overall_sum += SI_overall    '2012/08/20
                     SI_overall = SI_overall_sum / a  '2012/08/20
                     theta_sum += theta              '2012/08/20
@@ -414,8 +413,8 @@ Partial Public Class Form1
             If Log_sw = 1 Then
                 Display_Sound_intensity(2, averaging_status)
             ElseIf Log_sw = 2 Then             '2012/5/1
-                pr(1, "Log scale is inhibit in sound intensity mode.", "Log_sw is changed to 1.", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)   '2012/5/1
-                pr(0, "Fileout", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)                   '2012/5/1
+                pr(1, "Log scale is inhibit in sound intensity mode.", "Log_sw is changed to 1.")   '2012/5/1
+                pr(0, "Fileout")                   '2012/5/1
                 Log_sw = 1                          '2012/5/1
                 Display_Sound_intensity(2, averaging_status)     '2012/5/1
             Else
@@ -430,8 +429,7 @@ Partial Public Class Form1
 
     Public Sub cal_Sound_Intensity()
         Dim j, jj As Long
-        Dim jmax As Long
-        Dim FFT_max_abs, FFT_max_abs_shifted As Double
+        Dim FFT_max_abs As Double
         Dim w As Double
 
         ' The peak search starts from bin 1 of channel 1 even though bin 1 is not checked against

@@ -75,15 +75,13 @@ Partial Public Class Form1
         Request_sumpling_ratio = 8000
 
         Dim n_sp_f As Int64
-        Dim n_sp As Double
 
         ' Integer division picks a decimation step: Int(44100 / 8000) = 5, so the working rate is
         ' 44100 / 5 = 8820 Hz and s_dt_R is about 0.1134 ms. The menu default set below must agree
         ' with this.
         n_sp_f = Int(s_rate / Request_sumpling_ratio)
-        n_sp = n_sp_f
 
-        s_rate_R = s_rate / n_sp
+        s_rate_R = s_rate / n_sp_f
         s_dt_R = 1 / s_rate_R
 
         Dim d_freq_R As Double

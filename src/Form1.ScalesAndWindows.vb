@@ -46,7 +46,6 @@ Partial Public Class Form1
         Dim delta As Double
         Dim p As Long
         Dim myStr As String
-        Dim myCol As Color
 
         If isw = 2 Then
             ' draw TF skip

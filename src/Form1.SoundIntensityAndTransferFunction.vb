@@ -18,9 +18,6 @@ Partial Public Class Form1
         Dim myImage4 As Bitmap = New Bitmap(PictureBox4.Width, PictureBox4.Height)
         Dim g4 As Graphics = Graphics.FromImage(myImage4)
 
-        Dim TF_points(WaveSize - 1) As Point
-        Dim TF_ang_points(WaveSize - 1) As Point
-
         Dim myPoint_i(20) As Point
 
         Dim Momentary_SI As Double

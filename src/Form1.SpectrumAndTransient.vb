@@ -25,8 +25,6 @@ Partial Public Class Form1
         Dim p1(WaveSize - 1), p2(WaveSize - 1), p3(20) As Point
         Dim max, min As Double
         Dim oa_string As String
-        Dim alert_bcol As Color
-        Dim v() As String
 
         ' Only 1 and 2 are handled. Any other value asks the program to exit.
         If (isw <> 1) And (isw <> 2) Then
@@ -127,8 +125,7 @@ Partial Public Class Form1
                 ' clamp keeps the roughly 160-pixel label inside the box.
                 px = CInt(p2_Lx * max_FFT_freq(j) / ((s_rate_R / FFTWaveSize) * (WaveSize - 1))) + 2
                 If px > (p2_Lx - 160) Then px = p2_Lx - 160
-                v = New String() {Format(max_FFT_freq(j), "0"), " [Hz]   OA", CStr(j), " ", Format(Overall_FFT(j), "0"), " [EU]"}
-                oa_string = String.Concat(v)
+                oa_string = Format(max_FFT_freq(j), "0") & " [Hz]   OA" & CStr(j) & " " & Format(Overall_FFT(j), "0") & " [EU]"
                 Call FFT_Grh.DrawString(oa_string, Font, myBrush, px, py)
 
                 j = 2
@@ -138,8 +135,7 @@ Partial Public Class Form1
                 py = py + 10
                 px = CInt(p2_Lx * max_FFT_freq(j) / ((s_rate_R / FFTWaveSize) * (WaveSize - 1))) + 2
                 If px > (p2_Lx - 160) Then px = p2_Lx - 160
-                v = New String() {Format(max_FFT_freq(j), "0"), " [Hz]   OA", CStr(j), " ", Format(Overall_FFT(j), "0"), " [EU]"}
-                oa_string = String.Concat(v)
+                oa_string = Format(max_FFT_freq(j), "0") & " [Hz]   OA" & CStr(j) & " " & Format(Overall_FFT(j), "0") & " [EU]"
                 Call FFT_Grh.DrawString(oa_string, Font, myBrush, px, py)
 
                 '------------------------------------------------------
@@ -276,7 +272,6 @@ Partial Public Class Form1
 
 
     Private Sub Trigger_SW_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Trigger_SW.Click
-        Dim bcol As Color
         If trigger_switch = 2 Then  'Transition from 2 (RUN) to 1 (STOP)
             trigger_switch = 1
             Trigger_SW.Text = "Trigger OFF"
@@ -358,15 +353,13 @@ Partial Public Class Form1
         Dim py_pre As Int32
         Dim phase As Integer
         '-------------------------------------------------------------------------------------------------------
-        Dim five_dim_data(1000, 2) As Double  'Five quartile points of wave_d_R() of a-channel and b-channel
         Dim data_bmp As Bitmap
         Dim max, min As Double
         Dim max_val, min_val, delta_val As Double
-        Dim abs_max, ub_m As Double
+        Dim abs_max As Double
         Dim grh As Graphics
         Dim p(n_of_data_R) As Point
         Dim k0, k1 As Long
-        Dim col As Color
         Dim alert_message As String
         Dim answer As Integer
 
@@ -611,7 +604,6 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Averaging_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Averaging.Click
-        Dim col As Color
         Dim i As Long
         ' Only 1 and 2 toggle here. Any other value, including 3, goes to the error branch.
         If averaging_status = 2 Then  ' 2 ->  Display graph only 
@@ -656,15 +648,13 @@ Partial Public Class Form1
         Dim d_freq_R, a_w As Double
         Dim i As Long
         Dim r1 As Long
-        Dim f As Double
 
         Request_sumpling_ratio = 44100.0#
 
         ' r1 is a whole-number divisor, so s_rate_R is s_rate / r1 and can differ from the
         ' requested 44100. Example: s_rate = 48000 gives r1 = 1 and s_rate_R = 48000.
         r1 = Int(s_rate / Request_sumpling_ratio)
-        f = r1
-        s_rate_R = s_rate / f
+        s_rate_R = s_rate / r1
         s_dt_R = 1.0# / s_rate_R
 
         ' Bin spacing of a 2048-point FFT. Bin i has frequency (i - 1) * d_freq_R, so 1024 bins reach

@@ -39,11 +39,7 @@ Partial Public Class Form1
             ReDim bs(CInt(fs.Length - 1))
             fs.Read(bs, 0, bs.Length)
 
-            Dim l1 As Long
-            l1 = fs.Length
-            Dim l2 As Long
-            l2 = bs.Length
-            pr(0, WaveFile, "fs.Length", l1, "bs.Length", l2)
+            pr(0, WaveFile, "fs.Length", fs.Length, "bs.Length", bs.Length)
             fs.Close()
 
             Dim i As Long
@@ -59,19 +55,14 @@ Partial Public Class Form1
             pr(0, bs(i), bs(i + 1), bs(i + 2), bs(i + 3), bs(i + 4), bs(i + 5), bs(i + 6), bs(i + 7))
             ' Bytes 24 to 27 form the sample rate, little-endian; for example bytes 68, 172, 0
             ' and 0 give 172*256+68 = 44100.
-            s_rate = CDbl(BitConverter.ToUInt32(bs, 24))
+            s_rate = BitConverter.ToUInt32(bs, 24)
             s_dt = 1 / s_rate
-            ' WaveFile is reused here to hold the requested rate as text; the file name is no
-            ' longer needed after this point.
-            WaveFile = CStr(Request_sumpling_ratio)
             Dim k_Request_sumpling_ratio As Long
             ' Int truncates the ratio: 44100 / 4000 = 11.025 gives 11, and s_rate_R becomes
             ' 44100 / 11 = 4009.09 Hz rather than exactly the requested rate. A file slower than
             ' the request keeps its own rate (ratio 1).
-            k_Request_sumpling_ratio = Math.Max(1, CLng(Int(s_rate / CDbl(WaveFile)))) ' resampling ratio
-            Dim Fk_Request_sumpling_ratio As Double
-            Fk_Request_sumpling_ratio = CDbl(k_Request_sumpling_ratio)
-            s_rate_R = s_rate / Fk_Request_sumpling_ratio ' sampling rate of resampled
+            k_Request_sumpling_ratio = Math.Max(1, CLng(Int(s_rate / Request_sumpling_ratio))) ' resampling ratio
+            s_rate_R = s_rate / k_Request_sumpling_ratio ' sampling rate of resampled
             s_dt_R = 1 / s_rate_R                         ' dt of resampled
             Dim st As String
             ' Byte 22 is taken as the channel count. Any count other than 1 or 2 stops here,
@@ -135,7 +126,7 @@ Partial Public Class Form1
                     ' the data at byte 44, both step sizes of 2 and 4 land on these multiples.
                     If i Mod 10000 = 0 Then pr(1, "Data reading...", "i", i)
                 Loop
-                n_of_data = CLng(m)
+                n_of_data = m
             Else ' stereo
                 ' Starting 4 bytes before the data and stepping by 4 makes the first frame begin
                 ' at the data chunk's first byte. Each stereo frame is 4 bytes, with the first
@@ -183,7 +174,7 @@ Partial Public Class Form1
                     End If
                     If i Mod 10000 = 0 Then pr(1, "Data reading...", "i", i)
                 Loop
-                n_of_data = CLng(m)
+                n_of_data = m
             End If
 
             Dim ii As Long, iR As Long, wav_sum As Double
@@ -211,7 +202,7 @@ Partial Public Class Form1
                     iR = iR + 1
                     ' Each output is the plain mean of k consecutive inputs, for example (10 + 20
                     ' + 30) / 3 = 20 for k = 3.
-                    wave_d_R(iR, 1) = wav_sum / Fk_Request_sumpling_ratio
+                    wave_d_R(iR, 1) = wav_sum / k_Request_sumpling_ratio
                     If iR = 1 Then
                         wave_d_R_max(1) = wave_d_R(iR, 1)
                         wave_d_R_min(1) = wave_d_R(iR, 1)
@@ -239,8 +230,8 @@ Partial Public Class Form1
                         w2_sum = w2_sum + wave_d(ii, 2)
                     Next m
                     iR = iR + 1
-                    wave_d_R(iR, 1) = w1_sum / Fk_Request_sumpling_ratio
-                    wave_d_R(iR, 2) = w2_sum / Fk_Request_sumpling_ratio
+                    wave_d_R(iR, 1) = w1_sum / k_Request_sumpling_ratio
+                    wave_d_R(iR, 2) = w2_sum / k_Request_sumpling_ratio
                     If iR = 1 Then
                         wave_d_R_max(1) = wave_d_R(iR, 1)
                         wave_d_R_max(2) = wave_d_R(iR, 2)

@@ -16,12 +16,10 @@ Partial Public Class Form1
         Dim rn1 As Long, rn2 As Long, i_op As Long
         Dim read_Nf As Long
         Dim i_reduc_ratio As Long
-        Dim s_rate_R_double As Double
         Dim sum1 As Double, sum2 As Double
-        Dim tt As Double
         Dim msg As String
 
-        Dim ave As Double, averange(2) As Double
+        Dim averange(2) As Double
 
         ierr = 1
 
@@ -50,7 +48,6 @@ Partial Public Class Form1
         mono_ste = 2
         'Read wav data and calculate sampling rate
         data = 0
-        tt = -1 * s_dt
         i_op = Wave_data_chunk(buf, d_end) - 4
         averange(1) = 0
         averange(2) = 0
@@ -60,7 +57,6 @@ Partial Public Class Form1
             i_op = i_op + 4
             If i_op + 3 > d_end - 1 Then Exit Do
             data = data + 1
-            tt = tt + s_dt
             rn1 = buf(i_op + 1) * 256 + buf(i_op)
             rn2 = buf(i_op + 3) * 256 + buf(i_op + 2)
             ' Two's-complement conversion of the 16-bit value, e.g. 65535 becomes -1 and 32768
@@ -133,14 +129,12 @@ Partial Public Class Form1
         'リサンプリングのルーチン   
         If Math.Abs(Request_sumpling_ratio - 44100) < zero Then
             i_reduc_ratio = 1
-            s_rate_R = i_reduc_ratio
-            s_rate_R = s_rate / s_rate_R
+            s_rate_R = s_rate / i_reduc_ratio
             s_dt_R = 1 / s_rate_R
             sum1 = 0
             sum2 = 0
             i_op = 0
             data = 0
-            tt = -1 * s_dt_R
 
             For read_Nf = 1 To n_of_data
                 data = data + 1
@@ -158,17 +152,14 @@ Partial Public Class Form1
             ' request, e.g. 44100/8000 gives 5 and a rate of 8820 Hz. A recording slower than the
             ' request keeps its own rate (ratio 1).
             i_reduc_ratio = Math.Max(1, Int(s_rate / Request_sumpling_ratio))
-            s_rate_R_double = i_reduc_ratio
-            s_rate_R = s_rate / s_rate_R_double 'Hz'
+            s_rate_R = s_rate / i_reduc_ratio 'Hz'
             s_dt_R = 1 / s_rate_R   'Hz'
             sum1 = 0
             sum2 = 0
             i_op = 0
             data = 0
-            tt = -1 * s_dt_R
 
             Do
-                ave = 0
                 sum1 = 0
                 sum2 = 0
                 For rn1 = 1 To i_reduc_ratio
@@ -181,10 +172,9 @@ Partial Public Class Form1
                 Next
 
                 data = data + 1
-                ' s_rate_R_double equals the ratio here, so each output sample is the mean of one
-                ' block.
-                wave_d_R(data, 1) = sum1 / s_rate_R_double
-                wave_d_R(data, 2) = sum2 / s_rate_R_double
+                ' Each output sample is the mean of one block.
+                wave_d_R(data, 1) = sum1 / i_reduc_ratio
+                wave_d_R(data, 2) = sum2 / i_reduc_ratio
 
                 'Calculate max and min
                 If data = 1 Then

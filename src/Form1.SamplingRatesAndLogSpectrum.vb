@@ -70,7 +70,7 @@ Partial Public Class Form1
         stop_request = 1 'Request from this function to stop
     End Sub
 
-    Private Sub Set_14700_Hz_Click_1(sender As Object, e As EventArgs) Handles Set_14700_Hz.Click
+    Private Sub Set_14700_Hz_Click(sender As Object, e As EventArgs) Handles Set_14700_Hz.Click
         Request_sumpling_ratio = 12000
 
         Dim f0, amp, A_weight_dB As Double
@@ -542,13 +542,12 @@ Partial Public Class Form1
         grp2.DrawString(Format(max_FFT_freq(i_max_amp), "0") & " [Hz]   OA" & i_max_amp & " " & Format(20 * Log10(Overall_FFT(i_max_amp)), "0") & " [dB]", Font, myBrush, x, y)
 
         Dim i, sc_x, sc_y As Long
-        Dim sc_max, sc_dy As Double
+        Dim sc_dy As Double
 
         '' Absolute value, ch 1 
         myPen.Color = myCol7
 
-        sc_max = p2_Ly
-        sc_dy = sc_max ' = p2_Ly
+        sc_dy = p2_Ly
 
 
         ' CH 1

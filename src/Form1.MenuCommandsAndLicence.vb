@@ -171,7 +171,7 @@ Partial Public Class Form1
         objFile.Write(muraWave, 0, muraWave.Length)
         objFile.Close()
 
-        Call pr(1, "Wave data generated", "riff_size", buffer_size, "n_of_sampling", wave_size)
+        Call pr(1, "Wave data generated", "filesize", buffer_size, "n_of_sampling", wave_size)
         Call pr(0, "Fileout")
 
     End Sub

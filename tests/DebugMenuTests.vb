@@ -7,6 +7,7 @@ Public Class DebugMenuTests
                 Click(form, "GenerateWaveFile", wave)
                 Dim bytes = File.ReadAllBytes(wave)
                 Assert.Equal(176444, bytes.Length)
+                Assert.Contains(MessageRows(), Function(r) r.Take(5).SequenceEqual({"Wave data generated", "filesize", "176444", "n_of_sampling", "44100"}))
 
                 Click(form, "Read_Wave_File_MenuItem", wave)
                 Assert.Equal(44100.0, GetField(form, "s_rate"))
